@@ -1,19 +1,14 @@
-Imports LORVAVEX.EVRERA.Classes
-
 Namespace Forms
 Public Class ayuda
-    Inherits Form
 
-    Public DataSource As DataTable
-    Public Filtro, Caption, Campo1, Campo2, Campo3, Titulo1, Titulo2, Titulo3 As String
-    Public SelectedRow As DataRow
+    Public Campo1, Campo2, Campo3, Titulo1, Titulo2, Titulo3 As String
 
     Public Sub New()
         InitializeComponent()
     End Sub
 
-    Private Sub InitializeComponent()
-        Me.Text = "ayuda"
-    End Sub
+    Protected Overrides Function Columnas() As String()
+        Return {Campo1, Titulo1, Campo2, Titulo2, Campo3, Titulo3}
+    End Function
 End Class
 End Namespace
