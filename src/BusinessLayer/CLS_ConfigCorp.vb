@@ -176,34 +176,34 @@ Public Class CLS_ConfigCorp
         sb.Append("<setup>")
         sb.Append("<system>")
         sb.Append("<database>")
-        sb.AppendFormat("<server value=""{0}"" />" & GetAttribute(Server) & "{1}", "/>")
-        sb.AppendFormat("<username value=""{0}"" />" & GetAttribute(Username) & "{1}", "/>")
-        sb.AppendFormat("<password value=""{0}"" />" & GetAttribute(Password) & "{1}", "/>")
-        sb.AppendFormat("<serverpassword value=""{0}"" />" & GetAttribute(ServerPassword) & "{1}", "/>")
-        sb.AppendFormat("<usernamepassword value=""{0}"" />" & GetAttribute(UsernamePassword) & "{1}", "/>")
-        sb.AppendFormat("<passwordpassword value=""{0}"" />" & GetAttribute(PasswordPassword) & "{1}", "/>")
-        sb.AppendFormat("<serverestuder value=""{0}"" />" & GetAttribute(ServerEstuder) & "{1}", "/>")
-        sb.AppendFormat("<usernameestuder value=""{0}"" />" & GetAttribute(UsernameEstuder) & "{1}", "/>")
-        sb.AppendFormat("<passwordestuder value=""{0}"" />" & GetAttribute(PasswordEstuder) & "{1}", "/>")
-        sb.AppendFormat("<dbsystem value=""{0}"" />" & GetAttribute(DbSystem) & "{1}", "/>")
-        sb.AppendFormat("<dbpass value=""{0}"" />" & GetAttribute(DbPass) & "{1}", "/>")
-        sb.AppendFormat("<dbestuder value=""{0}"" />" & GetAttribute(DbEstuder) & "{1}", "/>")
-        sb.AppendFormat("<licensecode value=""{0}"" />" & GetAttribute(LicenseCode) & "{1}", "/>")
-        sb.AppendFormat("<projectcode value=""{0}"" />" & GetAttribute(ProjectCode) & "{1}", "/>")
-        sb.AppendFormat("<projectname value=""{0}"" />" & GetAttribute(ProjectName) & "{1}", "/>")
-        sb.AppendFormat("<licenseobjectid value=""{0}"" />" & GetAttribute(LicenseObjectId) & "{1}", "/>")
-        sb.AppendFormat("<licenseserial value=""{0}"" />" & GetAttribute(LicenseSerial) & "{1}", "/>")
-        sb.AppendFormat("<dbconsoftserver value=""{0}"" />" & GetAttribute(DbConsoftServer) & "{1}", "/>")
-        sb.AppendFormat("<dbconsoftuser value=""{0}"" />" & GetAttribute(DbConsoftUser) & "{1}", "/>")
-        sb.AppendFormat("<dbconsoftpassword value=""{0}"" />" & GetAttribute(DbConsoftPassword) & "{1}", "/>")
-        sb.AppendFormat("<dbconsoftdatabase value=""{0}"" />" & GetAttribute(DbConsoftDataBase) & "{1}", "/>")
+        sb.AppendFormat("<server value=""{0}"" />", GetAttribute(Server))
+        sb.AppendFormat("<username value=""{0}"" />", GetAttribute(Username))
+        sb.AppendFormat("<password value=""{0}"" />", GetAttribute(Password))
+        sb.AppendFormat("<serverpassword value=""{0}"" />", GetAttribute(ServerPassword))
+        sb.AppendFormat("<usernamepassword value=""{0}"" />", GetAttribute(UsernamePassword))
+        sb.AppendFormat("<passwordpassword value=""{0}"" />", GetAttribute(PasswordPassword))
+        sb.AppendFormat("<serverestuder value=""{0}"" />", GetAttribute(ServerEstuder))
+        sb.AppendFormat("<usernameestuder value=""{0}"" />", GetAttribute(UsernameEstuder))
+        sb.AppendFormat("<passwordestuder value=""{0}"" />", GetAttribute(PasswordEstuder))
+        sb.AppendFormat("<dbsystem value=""{0}"" />", GetAttribute(DbSystem))
+        sb.AppendFormat("<dbpass value=""{0}"" />", GetAttribute(DbPass))
+        sb.AppendFormat("<dbestuder value=""{0}"" />", GetAttribute(DbEstuder))
+        sb.AppendFormat("<licensecode value=""{0}"" />", GetAttribute(LicenseCode))
+        sb.AppendFormat("<projectcode value=""{0}"" />", GetAttribute(ProjectCode))
+        sb.AppendFormat("<projectname value=""{0}"" />", GetAttribute(ProjectName))
+        sb.AppendFormat("<licenseobjectid value=""{0}"" />", GetAttribute(LicenseObjectId))
+        sb.AppendFormat("<licenseserial value=""{0}"" />", GetAttribute(LicenseSerial))
+        sb.AppendFormat("<dbconsoftserver value=""{0}"" />", GetAttribute(DbConsoftServer))
+        sb.AppendFormat("<dbconsoftuser value=""{0}"" />", GetAttribute(DbConsoftUser))
+        sb.AppendFormat("<dbconsoftpassword value=""{0}"" />", GetAttribute(DbConsoftPassword))
+        sb.AppendFormat("<dbconsoftdatabase value=""{0}"" />", GetAttribute(DbConsoftDataBase))
         sb.Append("</database>")
         sb.Append("</system>")
         sb.Append("<license>")
-        sb.AppendFormat("<server value=""{0}"" />" & GetAttribute(LicenseServer) & "{1}", "/>")
-        sb.AppendFormat("<username value=""{0}"" />" & GetAttribute(LicenseUsername) & "{1}", "/>")
-        sb.AppendFormat("<password value=""{0}"" />" & GetAttribute(LicensePassword) & "{1}", "/>")
-        sb.AppendFormat("<database value=""{0}"" />" & GetAttribute(DbLicense) & "{1}", "/>")
+        sb.AppendFormat("<server value=""{0}"" />", GetAttribute(LicenseServer))
+        sb.AppendFormat("<username value=""{0}"" />", GetAttribute(LicenseUsername))
+        sb.AppendFormat("<password value=""{0}"" />", GetAttribute(LicensePassword))
+        sb.AppendFormat("<database value=""{0}"" />", GetAttribute(DbLicense))
         sb.Append("</license>")
         sb.Append("</setup>")
 
@@ -216,7 +216,7 @@ Public Class CLS_ConfigCorp
     ''' handled later by GetWriterAttribute.
     ''' </summary>
     Private Function GetAttrValue(section As String, key As String, defaultValue As String) As String
-        Dim setupNode As XmlNode = mvarsetup.SelectSingleNode(section & "/" & key & "/@value")
+        Dim setupNode As XmlNode = mvarsetup.SelectSingleNode(section & "/" & key & "[@value]")
         If setupNode IsNot Nothing Then
             Return setupNode.Attributes("value").InnerText
         Else
@@ -225,7 +225,7 @@ Public Class CLS_ConfigCorp
     End Function
 
     Private Sub SetAttrValue(section As String, key As String, value As String)
-        Dim writerNode As XmlNode = mvarsetup.SelectSingleNode(section & "/" & key & "/@value")
+        Dim writerNode As XmlNode = mvarsetup.SelectSingleNode(section & "/" & key & "[@value]")
         ' A key that is missing from the loaded document is skipped without an error. Save keeps
         ' only the keys already in mvarsetup, so a new setting also needs an element in
         ' LoadXMLSchema.
@@ -234,8 +234,8 @@ Public Class CLS_ConfigCorp
         End If
     End Sub
 
-    Public Function Copy() As CLS_Config99
-        Return CType(CLS_Reflection.CopyPropertyValues(Me), CLS_Config99)
+    Public Function Copy() As CLS_ConfigCorp
+        Return CType(CLS_Reflection.CopyPropertyValues(Me), CLS_ConfigCorp)
     End Function
 
     ''' <summary>
@@ -421,7 +421,7 @@ Public Class CLS_ConfigCorp
     End Function
 
     Private Shared Function getConnStr(server As String, database As String) As Object
-        Return String.Format("Server={0};Database={1};Integrated Security=SSPI;", database, server)
+        Return String.Format("Server={0};Database={1};Integrated Security=SSPI;", server, database)
     End Function
 
     Public ReadOnly Property SystemConnectionString As String
