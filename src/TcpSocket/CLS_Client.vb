@@ -36,17 +36,21 @@ Public Class CLS_Client
 
     Public Sub Connect(ByVal HostName As String, ByVal Port As Integer, ByVal ReconnectionTime As Integer)
         Disconnect()
-        _stop = New ManualResetEvent(False)
+        Dim stopSignal As New ManualResetEvent(False)
+        _stop = stopSignal
         _Connecting = True
-        Dim stopSignal As ManualResetEvent = _stop
         Dim worker As New Thread(Sub() Run(HostName, Port, ReconnectionTime, stopSignal)) With {.IsBackground = True}
         worker.Start()
     End Sub
 
     Public Sub Disconnect()
-        If _stop IsNot Nothing Then _stop.Set()
-        _Connecting = False
-        CloseSocket()
+        SyncLock _lock
+            If _stop IsNot Nothing Then _stop.Set()
+            _Connecting = False
+            If _tcp IsNot Nothing Then _tcp.Close()
+            _tcp = Nothing
+            _writer = Nothing
+        End SyncLock
     End Sub
 
     Public Sub Send(ByVal Data As String)
@@ -59,18 +63,13 @@ Public Class CLS_Client
     Private Sub Run(ByVal HostName As String, ByVal Port As Integer, ByVal ReconnectionTime As Integer, ByVal stopSignal As ManualResetEvent)
         Do
             Dim message As String
+            Dim tcp As New TcpClient()
             Try
-                Dim tcp As New TcpClient()
                 tcp.Connect(HostName, Port)
-                SyncLock _lock
-                    _tcp = tcp
-                    _writer = New StreamWriter(tcp.GetStream(), New UTF8Encoding(False)) With {.AutoFlush = True}
-                End SyncLock
-                If stopSignal.WaitOne(0) Then
-                    CloseSocket()
+                If Not SetSocket(stopSignal, tcp) Then
+                    tcp.Close()
                     Exit Do
                 End If
-                _Connecting = False
                 RaiseEvent OnServerConnection(Me, New ServerConnectionEventArgs(True, "Conectado a " & HostName & ":" & Port))
                 Dim reader As New StreamReader(tcp.GetStream(), Encoding.UTF8)
                 Do
@@ -82,19 +81,24 @@ Public Class CLS_Client
             Catch ex As Exception
                 message = ex.Message
             End Try
-            CloseSocket()
-            If stopSignal.WaitOne(0) Then Exit Do
-            _Connecting = True
+            tcp.Close()
+            If Not SetSocket(stopSignal, Nothing) Then Exit Do
             RaiseEvent OnServerConnection(Me, New ServerConnectionEventArgs(False, message))
         Loop Until stopSignal.WaitOne(ReconnectionTime)
     End Sub
 
-    Private Sub CloseSocket()
+    ''' <summary>
+    ''' Makes tcp (or no socket, while it reconnects) the one Send writes to, unless Disconnect has
+    ''' stopped this worker: a stopped worker leaves the state of a later Connect alone.
+    ''' </summary>
+    Private Function SetSocket(ByVal stopSignal As ManualResetEvent, ByVal tcp As TcpClient) As Boolean
         SyncLock _lock
-            If _tcp IsNot Nothing Then _tcp.Close()
-            _tcp = Nothing
-            _writer = Nothing
+            If stopSignal.WaitOne(0) Then Return False
+            _tcp = tcp
+            _writer = If(tcp Is Nothing, Nothing, New StreamWriter(tcp.GetStream(), New UTF8Encoding(False)) With {.AutoFlush = True})
+            _Connecting = tcp Is Nothing
+            Return True
         End SyncLock
-    End Sub
+    End Function
 End Class
 End Namespace
