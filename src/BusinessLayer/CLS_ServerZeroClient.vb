@@ -44,7 +44,7 @@ Namespace BusinessLayer
 		End Property
 		Public ReadOnly Property Connecting As Boolean
 			Get
-				Return _connecting
+				Return _client.Connecting
 			End Get
 		End Property
 
