@@ -16,9 +16,9 @@ Module Program
         Directory.CreateDirectory(folder)
         Dim config As New CLS_Config99(SISTEMA, folder)
         If Not File.Exists(config.ConfigFileName) Then
-            config.Server = args(0)
             config.Username = args(1)
             config.Password = args(2)
+            config.Server = args(0)
             config.DbSystem = "BOOK"
             config.DbPass = "PASS"
             config.DbEstuder = "SIST"

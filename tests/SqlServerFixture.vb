@@ -38,9 +38,9 @@ Public Class SqlServerFixture
         SqlHelper.ExecuteNonQuery(File.ReadAllText(Path.Combine(RepoRoot(), "src", "Database", "SIST.sql")), ConnectionString("SIST"))
 
         Config = New CLS_Config99()
-        Config.Server = "127.0.0.1," & Port
         Config.Username = User
         Config.Password = Password
+        Config.Server = "127.0.0.1," & Port
         Config.DbSystem = "BOOK"
         Config.DbPass = "PASS"
         Config.DbEstuder = "SIST"
