@@ -955,7 +955,7 @@ End Function
             frmV.Referencia = Referencia
             frmV.Saldo = Saldo
             frmV.FhaCorte = FhaCorte
-            frmV.lEsconderVentanaVacia = True
+            frmV.lEsconderVentanaVacia = lEsconderVentanaVacia
             frmV.ShowDialog()
             ' Returns True once the dialog closes, and False after an error.
             Return True
