@@ -5,10 +5,7 @@ Partial Class ayudaF4x
 
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
-        Me.SuspendLayout()
-        Me.ClientSize = New System.Drawing.Size(700, 398)
         Me.Name = "ayudaF4x"
-        Me.ResumeLayout(False)
     End Sub
 End Class
 End Namespace

@@ -5,10 +5,7 @@ Partial Class ayudaF4x__CxC
 
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
-        Me.SuspendLayout()
-        Me.ClientSize = New System.Drawing.Size(860, 398)
         Me.Name = "ayudaF4x__CxC"
-        Me.ResumeLayout(False)
     End Sub
 End Class
 End Namespace
