@@ -1,17 +1,39 @@
 Imports LORVAVEX.EVRERA.Classes
 
 Namespace Forms
+''' <summary>
+''' Entrada al sistema. Aceptar busca el par usuario/contraseña en Usuarios (PASS), con la
+''' contraseña guardada como la da Codifica_, y llena el CLS_USUARIO dado. bSalir queda en True
+''' mientras no entre nadie (Salir, Escape o cerrar la ventana).
+''' </summary>
 Public Class xLogin
-    Inherits Form
 
-    Public bSalir As Boolean
+    Public bSalir As Boolean = True
+    Private mUsuario As CLS_USUARIO
 
     Public Sub New(ByVal Usuario As CLS_USUARIO)
         InitializeComponent()
+        mUsuario = Usuario
     End Sub
 
-    Private Sub InitializeComponent()
-        Me.Text = "xLogin"
+    Private Sub btnAceptar_Click(sender As Object, e As EventArgs) Handles btnAceptar.Click
+        Dim dt As DataTable = Tabla_("SELECT IdUsuario, Login, Nombre, Iniciales, Nivel FROM Usuarios WHERE Login = @Login AND Password = @Password",
+                                     CONFIG.CONN_STRING_PASS, "@Login", txtLogin.Text.Trim, "@Password", Codifica_(txtPassword.Text))
+        If dt.Rows.Count = 0 Then
+            lblMensaje.Text = "Usuario o contraseña incorrectos."
+            txtPassword.Clear()
+            txtPassword.Focus()
+            Return
+        End If
+        Dim r As DataRow = dt.Rows(0)
+        mUsuario.ID = CInt(r("IdUsuario"))
+        mUsuario.Login = r("Login").ToString
+        mUsuario.Nombre = r("Nombre").ToString
+        mUsuario.Iniciales = r("Iniciales").ToString
+        mUsuario.Nivel = CInt(r("Nivel"))
+        bSalir = False
+        DialogResult = DialogResult.OK
     End Sub
+
 End Class
 End Namespace
