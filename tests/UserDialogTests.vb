@@ -7,10 +7,32 @@ Imports LORVAVEX.EVRERA.Forms
 ''' </summary>
 <Collection("db")>
 Public Class UserDialogTests
+    Implements IDisposable
     Private ReadOnly fixture As SqlServerFixture
+    Private failure As Exception
 
     Public Sub New(ByVal fixture As SqlServerFixture)
         Me.fixture = fixture
+    End Sub
+
+    ''' <summary>
+    ''' WhenShown, and then the dialog is closed if it is still open, so that a broken dialog fails the
+    ''' test instead of hanging it; an error in the action fails the test in Dispose.
+    ''' </summary>
+    Private Sub Drive(Of T As Form)(ByVal action As Action(Of T))
+        WhenShown(Of T)(Sub(f)
+                            Try
+                                action(f)
+                            Catch ex As Exception
+                                If failure Is Nothing Then failure = ex
+                            Finally
+                                If Not f.IsDisposed AndAlso f.Visible Then f.Close()
+                            End Try
+                        End Sub)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If failure IsNot Nothing Then Throw New Exception("Dialog action failed", failure)
     End Sub
 
     Private Shared Function C(Of T As Control)(ByVal f As Control, ByVal name As String) As T
@@ -50,21 +72,25 @@ Public Class UserDialogTests
     Public Sub LoginFillsTheUserOnAGoodPairAndRefusesAWrongOne()
         Dim id As Integer = NewUser("ana", "Clave1", "Ana Torres")
         Dim user As New CLS_USUARIO
-        WhenShown(Of xLogin)(Sub(f)
-                                 Put(f, "txtLogin", "ana") : Put(f, "txtPassword", "Clave1") : Click(f, "btnAceptar")
-                             End Sub)
+        Drive(Of xLogin)(Sub(f)
+                             Put(f, "txtLogin", "ana") : Put(f, "txtPassword", "Clave1") : Click(f, "btnAceptar")
+                         End Sub)
         Assert.True(Funciones.login_(user))
         Assert.Equal({id.ToString, "ana", "Ana Torres", "An", "1"}, {user.ID.ToString, user.Login, user.Nombre, user.Iniciales, user.Nivel.ToString})
 
-        Dim said As String = Nothing, stayed As Boolean
-        WhenShown(Of xLogin)(Sub(f)
-                                 Put(f, "txtLogin", "ana") : Put(f, "txtPassword", "clave1") : Click(f, "btnAceptar")
-                                 said = C(Of Label)(f, "lblMensaje").Text : stayed = f.Visible
-                                 Click(f, "btnSalir")
-                             End Sub)
+        Dim said As New List(Of String), stayed As Boolean
+        Drive(Of xLogin)(Sub(f)
+                             Put(f, "txtLogin", "ana")
+                             For Each password As String In {"", "clave1"}
+                                 Put(f, "txtPassword", password) : Click(f, "btnAceptar") : said.Add(C(Of Label)(f, "lblMensaje").Text)
+                                 C(Of Label)(f, "lblMensaje").Text = ""
+                             Next
+                             stayed = f.Visible
+                             Click(f, "btnSalir")
+                         End Sub)
         Dim other As New CLS_USUARIO
         Assert.False(Funciones.login_(other))
-        Assert.Equal("Usuario o contraseña incorrectos.", said)
+        Assert.Equal({"Usuario o contraseña incorrectos.", "Usuario o contraseña incorrectos."}, said)
         Assert.True(stayed)
         Assert.Equal(0, other.ID)
     End Sub
@@ -72,23 +98,23 @@ Public Class UserDialogTests
     <Fact>
     Public Sub ChPassChangesThePasswordOnlyWithTheCurrentOneAndAMatchingConfirmation()
         Dim user As New CLS_USUARIO With {.ID = NewUser("beto", "Vieja1", "Beto Luna")}
-        WhenShown(Of ChPass)(Sub(f)
-                                 Put(f, "txtActual", "Vieja1") : Put(f, "txtNueva", "Nueva2") : Put(f, "txtConfirma", "Nueva2")
-                                 Click(f, "btnAceptar")
-                             End Sub)
+        Drive(Of ChPass)(Sub(f)
+                             Put(f, "txtActual", "Vieja1") : Put(f, "txtNueva", "Nueva2") : Put(f, "txtConfirma", "Nueva2")
+                             Click(f, "btnAceptar")
+                         End Sub)
         Funciones.ChPass_(user)
         Assert.Equal(Funciones.Codifica_("Nueva2"), Db("PASS", "SELECT Password FROM Usuarios WHERE IdUsuario = @Id", "@Id", user.ID))
 
         Dim said As New List(Of String)
         Using opener As New Form
             opener.Show()
-            WhenShown(Of ChPass)(Sub(f)
-                                     Put(f, "txtActual", "Vieja1") : Put(f, "txtNueva", "Otra3") : Put(f, "txtConfirma", "Otra3")
-                                     Click(f, "btnAceptar") : said.Add(C(Of Label)(f, "lblMensaje").Text)
-                                     Put(f, "txtActual", "Nueva2") : Put(f, "txtConfirma", "Otra4")
-                                     Click(f, "btnAceptar") : said.Add(C(Of Label)(f, "lblMensaje").Text)
-                                     Click(f, "btnCancelar")
-                                 End Sub)
+            Drive(Of ChPass)(Sub(f)
+                                 Put(f, "txtActual", "Vieja1") : Put(f, "txtNueva", "Otra3") : Put(f, "txtConfirma", "Otra3")
+                                 Click(f, "btnAceptar") : said.Add(C(Of Label)(f, "lblMensaje").Text)
+                                 Put(f, "txtActual", "Nueva2") : Put(f, "txtConfirma", "Otra4")
+                                 Click(f, "btnAceptar") : said.Add(C(Of Label)(f, "lblMensaje").Text)
+                                 Click(f, "btnCancelar")
+                             End Sub)
             Funciones.ChPass_(user, opener)
         End Using
         Assert.Equal({"La contraseña actual no es correcta.", "La confirmación no coincide con la nueva contraseña."}, said)
@@ -102,20 +128,19 @@ Public Class UserDialogTests
         Db("PASS", insert, "@De", dario, "@Para", carla, "@Fecha", Now.AddDays(-1), "@Asunto", "Viejo", "@Texto", "Junta el lunes")
         Db("PASS", insert, "@De", dario, "@Para", carla, "@Fecha", Now, "@Asunto", "Nuevo", "@Texto", "Junta cancelada")
         Dim subjects As New List(Of String), shown As String = Nothing
-        WhenShown(Of Mensajes)(Sub(f)
-                                   Dim list As ListView = C(Of ListView)(f, "lvMensajes")
-                                   For Each item As ListViewItem In list.Items
-                                       subjects.Add(item.SubItems(1).Text & "/" & item.SubItems(2).Text)
-                                   Next
-                                   list.Items(1).Selected = True
-                                   shown = C(Of TextBox)(f, "txtLeido").Text
-                                   list.Items(0).Selected = True
-                                   Click(f, "btnEliminar")
-                                   C(Of ComboBox)(f, "cboPara").SelectedValue = dario
-                                   Put(f, "txtAsunto", "Respuesta") : Put(f, "txtTexto", "Enterada")
-                                   Click(f, "btnEnviar")
-                                   f.Close()
-                               End Sub)
+        Drive(Of Mensajes)(Sub(f)
+                               Dim list As ListView = C(Of ListView)(f, "lvMensajes")
+                               For Each item As ListViewItem In list.Items
+                                   subjects.Add(item.SubItems(1).Text & "/" & item.SubItems(2).Text)
+                               Next
+                               list.Items(1).Selected = True
+                               shown = C(Of TextBox)(f, "txtLeido").Text
+                               list.Items(0).Selected = True
+                               Click(f, "btnEliminar")
+                               C(Of ComboBox)(f, "cboPara").SelectedValue = dario
+                               Put(f, "txtAsunto", "Respuesta") : Put(f, "txtTexto", "Enterada")
+                               Click(f, "btnEnviar")
+                           End Sub)
         Funciones.Mensajes_(New CLS_USUARIO With {.ID = carla})
         Assert.Equal({"Dario Paz/Nuevo", "Dario Paz/Viejo"}, subjects)
         Assert.Equal("Junta el lunes", shown)
@@ -133,11 +158,11 @@ Public Class UserDialogTests
         Dim seen As New List(Of String)
         Dim view = Function(first As Boolean, last As Boolean, button As String) As mensajes_visor
                        Dim visor As New mensajes_visor(user, id) With {.firstRecord = first, .lastRecord = last}
-                       WhenShown(Of mensajes_visor)(Sub(f)
-                                                        seen.Add(String.Join("|", C(Of Label)(f, "lblFecha").Text, C(Of Label)(f, "lblHora").Text, C(Of Label)(f, "lblRemitente").Text,
-                                                                             C(Of TextBox)(f, "txtTexto").Text, C(Of Button)(f, "btnAnterior").Enabled, C(Of Button)(f, "btnSiguiente").Enabled))
-                                                        Click(f, button)
-                                                    End Sub)
+                       Drive(Of mensajes_visor)(Sub(f)
+                                                    seen.Add(String.Join("|", C(Of Label)(f, "lblFecha").Text, C(Of Label)(f, "lblHora").Text, C(Of Label)(f, "lblRemitente").Text,
+                                                                         C(Of TextBox)(f, "txtTexto").Text, C(Of Button)(f, "btnAnterior").Enabled, C(Of Button)(f, "btnSiguiente").Enabled))
+                                                    Click(f, button)
+                                                End Sub)
                        visor.ShowDialog()
                        Return visor
                    End Function
@@ -155,17 +180,16 @@ Public Class UserDialogTests
         Db("SIST", insert, "@P", "¿Cómo imprimo?", "@R", "Con F8.", "@I", "JL", "@A", "Jose Lara")
         Db("SIST", insert, "@P", "¿Cómo salgo?", "@R", "Con Esc.", "@I", "JL", "@A", "Jose Lara")
         Dim answer As String = Nothing
-        WhenShown(Of Preguntas)(Sub(f)
-                                    Dim list As ListView = C(Of ListView)(f, "lvPreguntas")
-                                    list.FindItemWithText("¿Cómo imprimo?").Selected = True
-                                    answer = C(Of TextBox)(f, "txtRespuesta").Text
-                                    Put(f, "txtRespuesta", "Con Ctrl+P.") : Click(f, "btnGuardar")
-                                    Click(f, "btnNueva") : Put(f, "txtPregunta", "¿Dónde están mis mensajes?") : Put(f, "txtRespuesta", "En el buzón.")
-                                    Click(f, "btnGuardar")
-                                    list.FindItemWithText("¿Cómo salgo?").Selected = True
-                                    Click(f, "btnEliminar")
-                                    f.Close()
-                                End Sub)
+        Drive(Of Preguntas)(Sub(f)
+                                Dim list As ListView = C(Of ListView)(f, "lvPreguntas")
+                                list.FindItemWithText("¿Cómo imprimo?").Selected = True
+                                answer = C(Of TextBox)(f, "txtRespuesta").Text
+                                Put(f, "txtRespuesta", "Con Ctrl+P.") : Click(f, "btnGuardar")
+                                Click(f, "btnNueva") : Put(f, "txtPregunta", "¿Dónde están mis mensajes?") : Put(f, "txtRespuesta", "En el buzón.")
+                                Click(f, "btnGuardar")
+                                list.FindItemWithText("¿Cómo salgo?").Selected = True
+                                Click(f, "btnEliminar")
+                            End Sub)
         Funciones.Teclas_(Nothing, New KeyEventArgs(Keys.P Or Keys.Alt), New CLS_USUARIO With {.Iniciales = "EG", .Nombre = "Elena Gil", .Nivel = 1})
         Assert.Equal("Con F8.", answer)
         Assert.Equal("Con Ctrl+P.|Elena Gil", Db("SIST", "SELECT Respuesta, Autor FROM Preguntas WHERE Pregunta = @P", "@P", "¿Cómo imprimo?"))
@@ -176,10 +200,9 @@ Public Class UserDialogTests
     <Fact>
     Public Sub PreguntasIsReadOnlyBelowLevelOne()
         Dim state As String = Nothing
-        WhenShown(Of Preguntas)(Sub(f)
-                                    state = String.Join("|", C(Of TextBox)(f, "txtRespuesta").ReadOnly, C(Of Button)(f, "btnGuardar").Visible, C(Of Button)(f, "btnEliminar").Visible)
-                                    f.Close()
-                                End Sub)
+        Drive(Of Preguntas)(Sub(f)
+                                state = String.Join("|", C(Of TextBox)(f, "txtRespuesta").ReadOnly, C(Of Button)(f, "btnGuardar").Visible, C(Of Button)(f, "btnEliminar").Visible)
+                            End Sub)
         Funciones.Teclas_(Nothing, New KeyEventArgs(Keys.P Or Keys.Alt), New CLS_USUARIO With {.Nivel = 2})
         Assert.Equal("True|False|False", state)
     End Sub
@@ -192,16 +215,15 @@ Public Class UserDialogTests
             Dim field As New TextBox With {.Name = "txtCliente"}
             host.Controls.Add(field)
             For Each note As String In {"Cliente moroso", "Cliente al corriente"}
-                WhenShown(Of Nota)(Sub(f)
-                                       seen.Add(C(Of TextBox)(f, "txtNota").Text)
-                                       Put(f, "txtNota", note) : Click(f, "btnGuardar")
-                                   End Sub)
+                Drive(Of Nota)(Sub(f)
+                                   seen.Add(C(Of TextBox)(f, "txtNota").Text)
+                                   Put(f, "txtNota", note) : Click(f, "btnGuardar")
+                               End Sub)
                 Funciones.Nota_(field, user, "2")
             Next
-            WhenShown(Of Nota)(Sub(f)
-                                   seen.Add(C(Of TextBox)(f, "txtNota").Text & "|" & C(Of Button)(f, "btnGuardar").Visible)
-                                   f.Close()
-                               End Sub)
+            Drive(Of Nota)(Sub(f)
+                               seen.Add(C(Of TextBox)(f, "txtNota").Text & "|" & C(Of Button)(f, "btnGuardar").Visible)
+                           End Sub)
             Funciones.Nota_(field, "Capture el cliente")
         End Using
         Assert.Equal({"", "Cliente moroso", "Capture el cliente|False"}, seen)
@@ -220,10 +242,9 @@ Public Class UserDialogTests
             Dim field As New TextBox With {.Name = "txtCliente"}
             host.Controls.Add(field)
             For Each open As Action In {Sub() Funciones.ayudaF1_(field), Sub() Funciones.ayudaF1_(field, New CLS_USUARIO, "3")}
-                WhenShown(Of AyudaF1)(Sub(f)
-                                          seen.Add(C(Of TextBox)(f, "txtAyuda").Text)
-                                          f.Close()
-                                      End Sub)
+                Drive(Of AyudaF1)(Sub(f)
+                                      seen.Add(C(Of TextBox)(f, "txtAyuda").Text)
+                                  End Sub)
                 open()
             Next
         End Using
@@ -237,17 +258,16 @@ Public Class UserDialogTests
         Db("SIST", insert, "@N", "Luis Mora", "@E", "Papelera Mora", "@T", "555-0100", "@M", "luis@mora.mx", "@D", "Centro 1")
         Db("SIST", insert, "@N", "Marta Sol", "@E", "Sol y Mar", "@T", "555-0200", "@M", "marta@sol.mx", "@D", "Playa 2")
         Dim found As New List(Of String)
-        WhenShown(Of Agenda)(Sub(f)
-                                 Dim list As ListView = C(Of ListView)(f, "lvContactos")
-                                 Put(f, "txtBuscar", "mora") : Click(f, "btnBuscar")
-                                 found.AddRange(list.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
-                                 list.Items(0).Selected = True
-                                 Put(f, "txtTelefono", "555-0101") : Click(f, "btnGuardar")
-                                 Click(f, "btnNuevo") : Put(f, "txtNombre", "Nora Paz") : Click(f, "btnGuardar")
-                                 Put(f, "txtBuscar", "Marta Sol") : Click(f, "btnBuscar")
-                                 list.Items(0).Selected = True : Click(f, "btnEliminar")
-                                 f.Close()
-                             End Sub)
+        Drive(Of Agenda)(Sub(f)
+                             Dim list As ListView = C(Of ListView)(f, "lvContactos")
+                             Put(f, "txtBuscar", "mora") : Click(f, "btnBuscar")
+                             found.AddRange(list.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+                             list.Items(0).Selected = True
+                             Put(f, "txtTelefono", "555-0101") : Click(f, "btnGuardar")
+                             Click(f, "btnNuevo") : Put(f, "txtNombre", "Nora Paz") : Click(f, "btnGuardar")
+                             Put(f, "txtBuscar", "Marta Sol") : Click(f, "btnBuscar")
+                             list.Items(0).Selected = True : Click(f, "btnEliminar")
+                         End Sub)
         Funciones.Agenda_()
         Assert.Equal({"Luis Mora"}, found)
         Assert.Equal("555-0101|Papelera Mora", Db("SIST", "SELECT Telefono, Empresa FROM Agenda WHERE Nombre = @N", "@N", "Luis Mora"))

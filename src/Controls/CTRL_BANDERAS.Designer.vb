@@ -72,6 +72,7 @@ Partial Class CTRL_BANDERAS
         Me.txtTexto.Name = "txtTexto"
         Me.txtTexto.ReadOnly = True
         Me.txtTexto.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
+        Me.txtTexto.TabStop = False
         Me.txtTexto.Size = New System.Drawing.Size(640, 200)
         '
         'btnAnterior

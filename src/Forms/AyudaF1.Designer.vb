@@ -29,6 +29,7 @@ Partial Class AyudaF1
         Me.txtAyuda.Name = "txtAyuda"
         Me.txtAyuda.ReadOnly = True
         Me.txtAyuda.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
+        Me.txtAyuda.TabStop = False
         Me.txtAyuda.Size = New System.Drawing.Size(464, 240)
         '
         'btnCerrar

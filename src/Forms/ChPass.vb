@@ -27,7 +27,8 @@ Public Class ChPass
 
     Private Sub btnAceptar_Click(sender As Object, e As EventArgs) Handles btnAceptar.Click
         Dim dt As DataTable = Tabla_("SELECT Password FROM Usuarios WHERE IdUsuario = @Id", CONFIG.CONN_STRING_PASS, "@Id", mUsuario.ID)
-        If dt.Rows.Count = 0 OrElse dt.Rows(0)("Password").ToString <> Codifica_(txtActual.Text) Then
+        ' Codifica_ no cifra un texto vacío: se revisa antes de llamarla.
+        If txtActual.Text = String.Empty OrElse dt.Rows.Count = 0 OrElse dt.Rows(0)("Password").ToString <> Codifica_(txtActual.Text) Then
             lblMensaje.Text = "La contraseña actual no es correcta."
         ElseIf txtNueva.Text = String.Empty Then
             lblMensaje.Text = "Escriba la nueva contraseña."

@@ -50,11 +50,11 @@ Partial Class Mensajes
         Me.lvMensajes.Size = New System.Drawing.Size(568, 120)
         Me.lvMensajes.View = System.Windows.Forms.View.Details
         Me.colFecha.Text = "Fecha"
-        Me.colFecha.Width = 110
+        Me.colFecha.Width = 125
         Me.colDe.Text = "De"
-        Me.colDe.Width = 160
+        Me.colDe.Width = 150
         Me.colAsunto.Text = "Asunto"
-        Me.colAsunto.Width = 290
+        Me.colAsunto.Width = 275
         '
         'txtLeido
         '

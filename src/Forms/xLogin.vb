@@ -17,9 +17,13 @@ Public Class xLogin
     End Sub
 
     Private Sub btnAceptar_Click(sender As Object, e As EventArgs) Handles btnAceptar.Click
-        Dim dt As DataTable = Tabla_("SELECT IdUsuario, Login, Nombre, Iniciales, Nivel FROM Usuarios WHERE Login = @Login AND Password = @Password",
-                                     CONFIG.CONN_STRING_PASS, "@Login", txtLogin.Text.Trim, "@Password", Codifica_(txtPassword.Text))
-        If dt.Rows.Count = 0 Then
+        ' Codifica_ no cifra un texto vacío: una contraseña vacía no entra.
+        Dim dt As DataTable = Nothing
+        If txtPassword.Text <> String.Empty Then
+            dt = Tabla_("SELECT IdUsuario, Login, Nombre, Iniciales, Nivel FROM Usuarios WHERE Login = @Login AND Password = @Password",
+                        CONFIG.CONN_STRING_PASS, "@Login", txtLogin.Text.Trim, "@Password", Codifica_(txtPassword.Text))
+        End If
+        If dt Is Nothing OrElse dt.Rows.Count = 0 Then
             lblMensaje.Text = "Usuario o contraseña incorrectos."
             txtPassword.Clear()
             txtPassword.Focus()
