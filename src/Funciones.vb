@@ -1161,7 +1161,7 @@ End Function
     Public Shared Function ChPass_(ByRef xUsr As CLS_USUARIO) As Boolean
         Dim frmc As New ChPass(xUsr)
         Try
-            frmc.ShowDialog()
+            Return frmc.ShowDialog() = DialogResult.OK
         Catch
         Finally
             frmc.Dispose()
@@ -1170,7 +1170,7 @@ End Function
     Public Shared Function ChPass_(ByRef xUsr As CLS_USUARIO, ByVal formPermisivos As Object) As Boolean
         Dim frmc As New ChPass(xUsr, formPermisivos)
         Try
-            frmc.ShowDialog()
+            Return frmc.ShowDialog() = DialogResult.OK
         Catch
         Finally
             frmc.Dispose()

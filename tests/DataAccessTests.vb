@@ -24,6 +24,7 @@ Public Class DataAccessTests
 
         Using connection As New SqlConnection(Sist)
             connection.Open()
+            Assert.Equal(2, SqlHelper.GetSchemaTable("SELECT Nombre, Telefono FROM Agenda", connection).Rows.Count)
             Assert.Equal(2, SqlHelper.ExecuteDatatable("SELECT * FROM Agenda", connection).Rows.Count)
             Using transaction As SqlTransaction = connection.BeginTransaction()
                 SqlHelper.ExecuteNonQuery("INSERT INTO Agenda (Nombre) VALUES ('Eva')", connection, transaction)
@@ -38,6 +39,10 @@ Public Class DataAccessTests
     Public Sub NonQueryScalarAndReaderRunTheirStatements()
         Assert.Equal(1, SqlHelper.ExecuteNonQuery("UPDATE Agenda SET Empresa = 'ACME' WHERE Nombre = 'Luis'", Sist))
         Assert.Equal("ACME", SqlHelper.ExecuteScalar("SELECT Empresa FROM Agenda WHERE Nombre = 'Luis'", Sist))
+        Dim update As New SqlCommand("UPDATE Agenda SET Empresa = @Empresa WHERE Nombre = 'Ana'")
+        update.Parameters.AddWithValue("@Empresa", "Sol")
+        Assert.Equal(1, SqlHelper.ExecuteNonQuery(update, Sist))
+        Assert.Equal("Sol", SqlHelper.ExecuteScalar("SELECT Empresa FROM Agenda WHERE Nombre = 'Ana'", Sist))
         Using reader As SqlDataReader = SqlHelper.ExecuteReader("SELECT Nombre FROM Agenda ORDER BY Nombre DESC", Sist)
             Assert.True(reader.Read())
             Assert.Equal("Luis", reader.GetString(0))
@@ -104,6 +109,7 @@ Public Class DataAccessTests
                 SqlHelper.ExecuteNonQuery("INSERT INTO Agenda (Nombre) VALUES ('Eva')", config.CONN_STRING_SIST)
                 SqlHelper.ExecuteNonQuery("INSERT INTO Sistemas (CmId, Nombre) VALUES (90, 'Prueba')", config.CONN_STRING_PASS)
                 Assert.Equal(3, SqlHelper.ExecuteDatatable("SELECT * FROM Agenda", config.CONN_STRING_SIST).Rows.Count)
+                Assert.Equal(1, SqlHelper.ExecuteDatatable("SELECT * FROM Agenda WHERE Nombre = @Nombre", New Hashtable From {{"@Nombre", "Eva"}}, config.CONN_STRING_SIST, 30).Rows.Count)
                 If commit Then
                     SqlHelper.CHKConnections.TransactionEstuder.Commit()
                     SqlHelper.CHKConnections.TransactionPassword.Commit()

@@ -102,7 +102,7 @@ Public Class UserDialogTests
                              Put(f, "txtActual", "Vieja1") : Put(f, "txtNueva", "Nueva2") : Put(f, "txtConfirma", "Nueva2")
                              Click(f, "btnAceptar")
                          End Sub)
-        Funciones.ChPass_(user)
+        Assert.True(Funciones.ChPass_(user))
         Assert.Equal(Funciones.Codifica_("Nueva2"), Db("PASS", "SELECT Password FROM Usuarios WHERE IdUsuario = @Id", "@Id", user.ID))
 
         Dim said As New List(Of String)
@@ -115,7 +115,7 @@ Public Class UserDialogTests
                                  Click(f, "btnAceptar") : said.Add(C(Of Label)(f, "lblMensaje").Text)
                                  Click(f, "btnCancelar")
                              End Sub)
-            Funciones.ChPass_(user, opener)
+            Assert.False(Funciones.ChPass_(user, opener))
         End Using
         Assert.Equal({"La contraseña actual no es correcta.", "La confirmación no coincide con la nueva contraseña."}, said)
         Assert.Equal(Funciones.Codifica_("Nueva2"), Db("PASS", "SELECT Password FROM Usuarios WHERE IdUsuario = @Id", "@Id", user.ID))

@@ -46,6 +46,7 @@ Public Class OledbHelper
             Return (ExecutaNoQuery_(cn, sql))
         Catch ex As Exception
             Windows.Forms.MessageBox.Show("Fehler: " & ex.Message)
+            Return (-1)
         Finally
             cn.Dispose()
         End Try

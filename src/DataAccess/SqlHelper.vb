@@ -75,7 +75,15 @@ Namespace DataAccess
                 If _CHKConnections IsNot Nothing Then
                     Dim conn As System.Tuple(Of SqlConnection, SqlTransaction) = GetCHKConnections(ConnectionString)
                     If Not conn Is Nothing Then
-                        Return ExecuteDatatable(SelectStatement, conn.Item1, conn.Item2)
+                        Dim ds As New DataTable
+                        Using Command As New SqlCommand(SelectStatement, conn.Item1, conn.Item2)
+                            Command.CommandTimeout = CommandTimeout
+                            Call AddSqlParameters(Command, Parameters)
+                            Using da As New SqlDataAdapter(Command)
+                                da.Fill(ds)
+                            End Using
+                        End Using
+                        Return ds
                     End If
                 Else
 
@@ -301,7 +309,11 @@ Namespace DataAccess
                             Return cmd.ExecuteNonQuery()
                         End If
                     Else
-                        Return cmd.ExecuteNonQuery()
+                        Using Connection As New SqlConnection(Connectionstring)
+                            Connection.Open()
+                            cmd.Connection = Connection
+                            Return cmd.ExecuteNonQuery()
+                        End Using
                     End If
 
                 Else
@@ -663,6 +675,7 @@ Namespace DataAccess
             Using Command As New SqlCommand(SQLStatement, Connection)
                 Dim Reader As SqlDataReader = Command.ExecuteReader()
                 Dim DT As DataTable = Reader.GetSchemaTable()
+                Reader.Close()
                 Return DT
             End Using
         End Function
