@@ -71,7 +71,12 @@ Public Class ConfigTests
         Dim config As CLS_Config99 = NewConfig()
         config.Server = " SRV1 "
         config.DbSystem = "MAIN"
-        Assert.Equal("Server=SRV1;Integrated Security=SSPI;AttachDBFilename="";database=MAIN;Connect Timeout=500", config.SystemConnectionString)
+        Assert.Equal("Server=SRV1;Integrated Security=SSPI;AttachDBFilename="""";database=MAIN;Connect Timeout=500", config.SystemConnectionString)
+        Assert.Equal("MAIN", New System.Data.SqlClient.SqlConnectionStringBuilder(config.SystemConnectionString).InitialCatalog)
+        config = NewConfig()
+        config.ServerPassword = "SRVP" : config.UsernamePassword = "pu" : config.PasswordPassword = "pp"
+        config.DbPass = "PASS"
+        Assert.Equal("Server=SRVP;uid=pu;pwd=pp;database=PASS;Connect Timeout=500", config.PassConnectionString)
         config = NewConfig()
         config.Username = "app"
         config.Password = "x"

@@ -186,8 +186,8 @@ Public Class CLS_Config99
             Else
                 ' The placeholders are swapped on purpose, {1} being the server and {0} the
                 ' database, so this gives "Server=SRV1;Integrated
-                ' Security=SSPI;AttachDBFilename=";database=MAIN;Connect Timeout=500".
-                _SystemConnectionString = String.Format("Server=" + "{1}" + ";Integrated Security=SSPI;AttachDBFilename=" + """" + ";database=" + "{0}" + ";Connect Timeout=500", _DbSistem.Trim, _Server.Trim)
+                ' Security=SSPI;AttachDBFilename="";database=MAIN;Connect Timeout=500".
+                _SystemConnectionString = String.Format("Server=" + "{1}" + ";Integrated Security=SSPI;AttachDBFilename=" + """""" + ";database=" + "{0}" + ";Connect Timeout=500", _DbSistem.Trim, _Server.Trim)
             End If
         End Set
     End Property
@@ -199,10 +199,10 @@ Public Class CLS_Config99
         Set(value As String)
             _DbPass = value
 
-            If Not String.IsNullOrEmpty(_Username) Then
+            If Not String.IsNullOrEmpty(_UsernamePassword) Then
                 _PassConnectionString = String.Format("Server=" + "{0}" + ";uid=" + "{1}" + ";pwd=" + "{2}" + ";database=" + "{3}" + ";Connect Timeout=500", _ServerPassword.Trim, _UsernamePassword.Trim, _PasswordPassword.Trim, _DbPass.Trim)
             Else
-                _PassConnectionString = String.Format("Server=" + "{1}" + ";Integrated Security=SSPI;AttachDBFilename=" + """" + ";database=" + "{0}" + ";Connect Timeout=500", _DbPass.Trim, _ServerPassword.Trim)
+                _PassConnectionString = String.Format("Server=" + "{1}" + ";Integrated Security=SSPI;AttachDBFilename=" + """""" + ";database=" + "{0}" + ";Connect Timeout=500", _DbPass.Trim, _ServerPassword.Trim)
             End If
         End Set
     End Property
@@ -215,10 +215,10 @@ Public Class CLS_Config99
             _DbEstuder = value
 
 
-            If Not String.IsNullOrEmpty(_Username) Then
+            If Not String.IsNullOrEmpty(_UsernameEstuder) Then
                 _EstuderConnectionString = String.Format("Server=" + "{0}" + ";uid=" + "{1}" + ";pwd=" + "{2}" + ";database=" + "{3}" + ";Connect Timeout=500", _ServerEstuder.Trim, _UsernameEstuder.Trim, _PasswordEstuder.Trim, _DbEstuder.Trim)
             Else
-                _EstuderConnectionString = String.Format("Server=" + "{1}" + ";Integrated Security=SSPI;AttachDBFilename=" + """" + ";database=" + "{0}" + ";Connect Timeout=500", _DbEstuder.Trim, _ServerEstuder.Trim)
+                _EstuderConnectionString = String.Format("Server=" + "{1}" + ";Integrated Security=SSPI;AttachDBFilename=" + """""" + ";database=" + "{0}" + ";Connect Timeout=500", _DbEstuder.Trim, _ServerEstuder.Trim)
             End If
         End Set
     End Property
@@ -398,7 +398,7 @@ Public Class CLS_Config99
             ' to Nothing makes every later setter call throw.
             _SystemConnectionString = String.Format("Server=" + "{0}" + ";uid=" + "{1}" + ";pwd=" + "{2}" + ";database=" + "{3}" + ";Connect Timeout=500", _Server.Trim, _Username.Trim, _Password.Trim, _DbSistem.Trim)
         Else
-            _SystemConnectionString = String.Format("Server=" + "{1}" + ";Integrated Security=SSPI;AttachDBFilename=" + """" + ";database=" + "{0}" + ";Connect Timeout=500", _DbSistem.Trim, _Server.Trim)
+            _SystemConnectionString = String.Format("Server=" + "{1}" + ";Integrated Security=SSPI;AttachDBFilename=" + """""" + ";database=" + "{0}" + ";Connect Timeout=500", _DbSistem.Trim, _Server.Trim)
         End If
 
         ' A blank Password-database server takes the main server's values, but user and password
@@ -413,7 +413,7 @@ Public Class CLS_Config99
         If Not String.IsNullOrEmpty(_UsernamePassword) Then
             _PassConnectionString = String.Format("Server=" + "{0}" + ";uid=" + "{1}" + ";pwd=" + "{2}" + ";database=" + "{3}" + ";Connect Timeout=500", _ServerPassword.Trim, _UsernamePassword.Trim, _PasswordPassword.Trim, _DbPass.Trim)
         Else
-            _PassConnectionString = String.Format("Server=" + "{1}" + ";Integrated Security=SSPI;AttachDBFilename=" + """" + ";database=" + "{0}" + ";Connect Timeout=500", _DbPass.Trim, _ServerPassword.Trim)
+            _PassConnectionString = String.Format("Server=" + "{1}" + ";Integrated Security=SSPI;AttachDBFilename=" + """""" + ";database=" + "{0}" + ";Connect Timeout=500", _DbPass.Trim, _ServerPassword.Trim)
         End If
 
         ' The Estuder database follows the same one-time fallback to the main server as the
@@ -427,7 +427,7 @@ Public Class CLS_Config99
         If Not String.IsNullOrEmpty(_UsernameEstuder) Then
             _EstuderConnectionString = String.Format("Server=" + "{0}" + ";uid=" + "{1}" + ";pwd=" + "{2}" + ";database=" + "{3}" + ";Connect Timeout=500", _ServerEstuder.Trim, _UsernameEstuder.Trim, _PasswordEstuder.Trim, _DbEstuder.Trim)
         Else
-            _EstuderConnectionString = String.Format("Server=" + "{1}" + ";Integrated Security=SSPI;AttachDBFilename=" + """" + ";database=" + "{0}" + ";Connect Timeout=500", _DbEstuder.Trim, _ServerEstuder.Trim)
+            _EstuderConnectionString = String.Format("Server=" + "{1}" + ";Integrated Security=SSPI;AttachDBFilename=" + """""" + ";database=" + "{0}" + ";Connect Timeout=500", _DbEstuder.Trim, _ServerEstuder.Trim)
         End If
     End Sub
 
