@@ -20,7 +20,7 @@ Friend Module Consultas
             For i As Integer = 0 To Valores.Length - 1 Step 2
                 Cmd.Parameters.AddWithValue(CStr(Valores(i)), Valores(i + 1))
             Next
-            SqlHelper.ExecuteScalar(Cmd, Conn)
+            SqlHelper.ExecuteNonQuery(Cmd, Conn)
         End Using
     End Sub
 End Module
