@@ -78,16 +78,21 @@ Public Class ConfigTests
         config.DbPass = "PASS"
         Assert.Equal("Server=SRVP;uid=pu;pwd=pp;database=PASS;Connect Timeout=500", config.PassConnectionString)
         config = NewConfig()
-        config.Username = "app"
-        config.Password = "x"
         config.Server = " SRV1 "
+        config.Username = "app"
+        config.Password = "w"
         config.DbSystem = "MAIN"
         config.DbPass = "PASS"
         config.DbEstuder = "SIST"
+        config.Password = "x"
         Assert.Equal("Server=SRV1;uid=app;pwd=x;database=MAIN;Connect Timeout=500", config.SystemConnectionString)
-        ' A blank Password or Estuder server takes the main server and login.
+        ' A blank Password or Estuder server takes the main server and login, and follows it until set on its own.
         Assert.Equal("Server=SRV1;uid=app;pwd=x;database=PASS;Connect Timeout=500", config.PassConnectionString)
         Assert.Equal("Server=SRV1;uid=app;pwd=x;database=SIST;Connect Timeout=500", config.EstuderConnectionString)
+        config.UsernameEstuder = "eu"
+        config.Password = "y"
+        Assert.Equal("Server=SRV1;uid=app;pwd=y;database=PASS;Connect Timeout=500", config.PassConnectionString)
+        Assert.Equal("Server=SRV1;uid=eu;pwd=x;database=SIST;Connect Timeout=500", config.EstuderConnectionString)
         config.LicenseServer = "LIC" : config.LicenseUsername = "lu" : config.LicensePassword = "lp" : config.DbLicense = "LDB"
         Assert.Equal("Server=LIC;uid=lu;pwd=lp;database=LDB", config.LicenseConnectionString)
     End Sub

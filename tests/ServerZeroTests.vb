@@ -92,12 +92,15 @@ Public Class ServerZeroTests
             Assert.Equal(request.Id, received.Id)
             Assert.Equal(Client.eRequestType.INICIAR_PROCESO, received.ResquestType)
             Assert.Equal("Año", received.Data)
+            ' The dates are marked UTC, so they must be the UTC time (tests/run sets a zone other than UTC).
+            Assert.InRange(received.RequestDate, Date.UtcNow.AddMinutes(-1), Date.UtcNow)
             Assert.Empty(a.Requests)
 
             b.Zero.SendResponse(New Client.Response(received.Id) With {.OK = True})
             WaitUntil(Function() a.Responses.Count = 1)
             Assert.Equal(request.Id, a.Responses.Single().RequestId)
             Assert.True(a.Responses.Single().OK)
+            Assert.InRange(a.Responses.Single().ResponseDate, Date.UtcNow.AddMinutes(-1), Date.UtcNow)
 
             Assert.Throws(Of Exception)(Sub() a.Zero.SendRequest(Nothing))
             Assert.Throws(Of Exception)(Sub() a.Zero.SendResponse(Nothing))

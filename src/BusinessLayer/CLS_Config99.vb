@@ -55,6 +55,10 @@ Public Class CLS_Config99
     Private _LicenseObjectId As String
     Private _LicenseSerial As String
     Private _LicenseConnectionString As String
+    ' True while the Password or Estuder login is the copy that the fallback took from the main
+    ' login, so that it keeps following the main login until it is set on its own.
+    Private _PasswordFollowsMain As Boolean
+    Private _EstuderFollowsMain As Boolean
 
     Public Sub New()
         ' This resolves against the current working directory, while the named constructor uses
@@ -115,6 +119,7 @@ Public Class CLS_Config99
         End Get
         Set(value As String)
             _ServerPassword = value
+            _PasswordFollowsMain = False
             LoadObjectProperties()
         End Set
     End Property
@@ -125,6 +130,7 @@ Public Class CLS_Config99
         End Get
         Set(value As String)
             _UsernamePassword = value
+            _PasswordFollowsMain = False
             LoadObjectProperties()
         End Set
     End Property
@@ -135,6 +141,7 @@ Public Class CLS_Config99
         End Get
         Set(value As String)
             _PasswordPassword = value
+            _PasswordFollowsMain = False
             LoadObjectProperties()
         End Set
     End Property
@@ -145,6 +152,7 @@ Public Class CLS_Config99
         End Get
         Set(value As String)
             _ServerEstuder = value
+            _EstuderFollowsMain = False
             LoadObjectProperties()
         End Set
     End Property
@@ -155,6 +163,7 @@ Public Class CLS_Config99
         End Get
         Set(value As String)
             _UsernameEstuder = value
+            _EstuderFollowsMain = False
             LoadObjectProperties()
         End Set
     End Property
@@ -165,6 +174,7 @@ Public Class CLS_Config99
         End Get
         Set(value As String)
             _PasswordEstuder = value
+            _EstuderFollowsMain = False
             LoadObjectProperties()
         End Set
     End Property
@@ -401,10 +411,10 @@ Public Class CLS_Config99
             _SystemConnectionString = String.Format("Server=" + "{1}" + ";Integrated Security=SSPI;AttachDBFilename=" + """""" + ";database=" + "{0}" + ";Connect Timeout=500", _DbSistem.Trim, _Server.Trim)
         End If
 
-        ' A blank Password-database server takes the main server's values, but user and password
-        ' are copied only in the same step, so once a server is set, later changes to the main
-        ' login no longer reach it.
-        If String.IsNullOrWhiteSpace(_ServerPassword) Then
+        ' A blank Password-database server takes the main server's values, and keeps taking them
+        ' on every later change of the main login until the Password login is set on its own.
+        If String.IsNullOrWhiteSpace(_ServerPassword) OrElse _PasswordFollowsMain Then
+            _PasswordFollowsMain = True
             _ServerPassword = If(String.IsNullOrWhiteSpace(_Server), String.Empty, _Server.Trim)
             _UsernamePassword = If(String.IsNullOrWhiteSpace(_Username), String.Empty, _Username.Trim)
             _PasswordPassword = If(String.IsNullOrWhiteSpace(_Password), String.Empty, _Password.Trim)
@@ -416,9 +426,10 @@ Public Class CLS_Config99
             _PassConnectionString = String.Format("Server=" + "{1}" + ";Integrated Security=SSPI;AttachDBFilename=" + """""" + ";database=" + "{0}" + ";Connect Timeout=500", _DbPass.Trim, _ServerPassword.Trim)
         End If
 
-        ' The Estuder database follows the same one-time fallback to the main server as the
-        ' Password database above.
-        If String.IsNullOrWhiteSpace(_ServerEstuder) Then
+        ' The Estuder database follows the main server in the same way as the Password database
+        ' above.
+        If String.IsNullOrWhiteSpace(_ServerEstuder) OrElse _EstuderFollowsMain Then
+            _EstuderFollowsMain = True
             _ServerEstuder = If(String.IsNullOrWhiteSpace(_Server), String.Empty, _Server.Trim)
             _UsernameEstuder = If(String.IsNullOrWhiteSpace(_Username), String.Empty, _Username.Trim)
             _PasswordEstuder = If(String.IsNullOrWhiteSpace(_Password), String.Empty, _Password.Trim)
@@ -664,6 +675,8 @@ Public Class CLS_Config99
 
         ' This runs after the whole system section is loaded, so the fallback for the Password and
         ' Estuder servers sees the values from the file.
+        _PasswordFollowsMain = False
+        _EstuderFollowsMain = False
         LoadObjectProperties()
 
         '---------xmlmConfig----------

@@ -259,12 +259,12 @@ Public Class CLS_EntityObject
                     'Copiando la entidad desde la informacion de la tabla
                     If Not ds Is Nothing Then
 
-                        ' Only the first row of the first table is copied into the object. If the
-                        ' file lacks a table named TableName, or that table has no rows, the
-                        ' current object is written out in its place.
+                        ' Only the first row of the table named TableName is copied into the
+                        ' object. If the file lacks that table, or it has no rows, the current
+                        ' object is written out in its place.
                         If ds.Tables.Count > 0 AndAlso ds.Tables.Contains(TableName) AndAlso ds.Tables(Me.TableName).Rows.Count > 0 Then
                             'si lo encuentra lo mapea por NAME de la propiedad
-                            EntityObjectInstance.FillEntityObject(EntityObject, ds.Tables(0).Rows.Item(0))
+                            EntityObjectInstance.FillEntityObject(EntityObject, ds.Tables(Me.TableName).Rows.Item(0))
                         Else
                             'No se ha creado el archivo fisico data.xml
                             WriteToXml(EntityObject, ds)

@@ -252,7 +252,7 @@ Namespace BusinessLayer
 			Public Sub New()
 				' Each request gets a new GUID. A Response refers to it through RequestId.
 				Id = Guid.NewGuid().ToString()
-				_requestDate = DateTime.SpecifyKind(Now, DateTimeKind.Utc)
+				_requestDate = DateTime.UtcNow
 			End Sub
 
 			Public Property Id As String
@@ -274,7 +274,7 @@ Namespace BusinessLayer
 
 			Public Sub New()
 				Id = Guid.NewGuid().ToString()
-				_responseDate = DateTime.SpecifyKind(Now, DateTimeKind.Utc)
+				_responseDate = DateTime.UtcNow
 			End Sub
 
 			''' <summary>
@@ -282,7 +282,7 @@ Namespace BusinessLayer
 			''' </summary>
 			Public Sub New(RequestId As String)
 				Id = Guid.NewGuid().ToString()
-				_responseDate = DateTime.SpecifyKind(Now, DateTimeKind.Utc)
+				_responseDate = DateTime.UtcNow
 				Me.RequestId = RequestId
 			End Sub
 

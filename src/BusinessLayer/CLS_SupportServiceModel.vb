@@ -172,7 +172,7 @@ Namespace BusinessLayer
                         responseData = System.Text.Encoding.ASCII.GetString(data, 0, bytes)
                         completeResponseData &= responseData
 
-                    Loop While responseData.Substring(responseData.Length - 1, 1) <> ControlChars.Cr
+                    Loop While bytes > 0 AndAlso responseData.Substring(responseData.Length - 1, 1) <> ControlChars.Cr
 
 
                     Console.WriteLine("Received: {0}", completeResponseData)
@@ -252,8 +252,8 @@ Namespace BusinessLayer
                         ' establece el endpoit y el binding
                         Me.WSHttpBinding_ = Me.GetWSHttpBinding(Me.ReadAttributeValue(o, "bindingConfiguration"))
                         ' The binding is assigned before the address. If the address cannot be
-                        ' parsed, the binding stays set, EndpointAddress_ stays Nothing, and the
-                        ' search continues with the next endpoint.
+                        ' parsed, the catch below clears the binding again, and the search
+                        ' continues with the next endpoint.
                         Me.EndpointAddress_ = Me.GetEndpointAddress(Me.ReadAttributeValue(o, "address"))
 
                         Exit Sub
@@ -261,6 +261,7 @@ Namespace BusinessLayer
 
                 Catch ex As Exception
                     ' ignore all exceptions
+                    Me.WSHttpBinding_ = Nothing
                 End Try
             Next
 

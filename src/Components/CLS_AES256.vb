@@ -20,8 +20,10 @@ Public Class CLS_AES256
 
             Using aes_alg As Aes = Aes.Create()
 
-                aes_alg.Key = SHA256.Create().ComputeHash(Encoding.UTF8.GetBytes(key))
-                aes_alg.IV = MD5.Create().ComputeHash(Encoding.UTF8.GetBytes(iv))
+                Using key_hash As SHA256 = SHA256.Create(), iv_hash As MD5 = MD5.Create()
+                    aes_alg.Key = key_hash.ComputeHash(Encoding.UTF8.GetBytes(key))
+                    aes_alg.IV = iv_hash.ComputeHash(Encoding.UTF8.GetBytes(iv))
+                End Using
                 Dim encryptor As ICryptoTransform = aes_alg.CreateEncryptor(aes_alg.Key, aes_alg.IV)
 
                 Using ms_encrypt As New MemoryStream
@@ -58,8 +60,10 @@ Public Class CLS_AES256
             Dim plain_text As String = Nothing
 
             Using aes_alg As Aes = Aes.Create()
-                aes_alg.Key = SHA256.Create().ComputeHash(Encoding.UTF8.GetBytes(key))
-                aes_alg.IV = MD5.Create().ComputeHash(Encoding.UTF8.GetBytes(iv))
+                Using key_hash As SHA256 = SHA256.Create(), iv_hash As MD5 = MD5.Create()
+                    aes_alg.Key = key_hash.ComputeHash(Encoding.UTF8.GetBytes(key))
+                    aes_alg.IV = iv_hash.ComputeHash(Encoding.UTF8.GetBytes(iv))
+                End Using
                 Dim decryptor As ICryptoTransform = aes_alg.CreateDecryptor(aes_alg.Key, aes_alg.IV)
 
                 Using ms_decrypt As New MemoryStream(Convert.FromBase64String(cipher_text))
