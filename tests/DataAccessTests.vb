@@ -103,6 +103,7 @@ Public Class DataAccessTests
     <Fact>
     Public Sub CheckModeRunsEveryStatementInsideItsTransactions()
         Dim config As CLS_Config99 = [GLOBAL].CONFIG
+        SqlHelper.ExecuteNonQuery("CREATE PROCEDURE Uno AS SELECT 1 AS Uno", Db.ConnectionString("master"))
         For Each commit As Boolean In {False, True}
             SqlHelper.CHKConnections = New CLS_CHKConnections(config.CONN_STRING_BOOK, config.CONN_STRING_SIST, config.CONN_STRING_PASS)
             Try
@@ -110,6 +111,9 @@ Public Class DataAccessTests
                 SqlHelper.ExecuteNonQuery("INSERT INTO Sistemas (CmId, Nombre) VALUES (90, 'Prueba')", config.CONN_STRING_PASS)
                 Assert.Equal(3, SqlHelper.ExecuteDatatable("SELECT * FROM Agenda", config.CONN_STRING_SIST).Rows.Count)
                 Assert.Equal(1, SqlHelper.ExecuteDatatable("SELECT * FROM Agenda WHERE Nombre = @Nombre", New Hashtable From {{"@Nombre", "Eva"}}, config.CONN_STRING_SIST, 30).Rows.Count)
+                ' A database none of the shared connections holds runs on its own connection.
+                Assert.Equal(1, CInt(SqlHelper.ExecuteScalar("SELECT 1", Db.ConnectionString("master"))))
+                Assert.Equal(1, SqlHelper.GetTableFromStoredProcedure("Uno", Db.ConnectionString("master")).Rows.Count)
                 If commit Then
                     SqlHelper.CHKConnections.TransactionEstuder.Commit()
                     SqlHelper.CHKConnections.TransactionPassword.Commit()
@@ -126,6 +130,7 @@ Public Class DataAccessTests
             Assert.Equal(If(commit, 3, 2), CInt(SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM Agenda", Sist)))
         Next
         SqlHelper.ExecuteNonQuery("DELETE FROM Sistemas WHERE CmId = 90", config.CONN_STRING_PASS)
+        SqlHelper.ExecuteNonQuery("DROP PROCEDURE Uno", Db.ConnectionString("master"))
     End Sub
 
     <Fact>

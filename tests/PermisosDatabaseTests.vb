@@ -24,7 +24,7 @@ Public Class PermisosDatabaseTests
     Public Sub SaveReplacesTheUsersFlagsOfOneSubsystem()
         Flags(2, 1, 4, 100).Save(7)
         Flags(1, 9).Save(7)
-        Assert.Equal({1, 4}, SetFlags(CLS_PERMISOS.GetPermisosByUserAndSystem_(2, 7)))
+        Assert.Equal({1, 4, 100}, SetFlags(CLS_PERMISOS.GetPermisosByUserAndSystem_(2, 7)))
         Flags(2, 5).Save(7, "2")
         Assert.Equal({5}, SetFlags(CLS_PERMISOS.GetPermisosByUserAndSystem_(2, 7)))
         Assert.Equal({9}, SetFlags(CLS_PERMISOS.GetPermisosByUserAndSystem_(1, 7)))
@@ -34,6 +34,20 @@ Public Class PermisosDatabaseTests
         Assert.Equal(2, CLS_PERMISOS.GetAllPermisosByUser_(7).Rows.Count)
         CLS_PERMISOS.GetPermisosByUserAndSystem_(2, 7).DeleteByUser(7)
         Assert.Equal(0, CLS_PERMISOS.GetAllPermisosByUser_(7).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AnInsertThatFailsKeepsTheFlagsThatWereSaved()
+        Const Table As String = "CREATE TABLE PaPerm (IDUSUARIO INT NOT NULL, CmIdSist INT NOT NULL, CmId INT NOT NULL{0})"
+        SqlHelper.ExecuteNonQuery("DROP TABLE PaPerm; " & String.Format(Table, " CHECK (CmId <> 7)"), Pass)
+        Try
+            Flags(2, 3).Save(7)
+            DialogDriver.WhenShown(Of Form)(Sub(f) f.Close()) ' the message of the failed save
+            Assert.Equal(0, Flags(2, 5, 7).Save(7))
+            Assert.Equal({3}, SetFlags(CLS_PERMISOS.GetPermisosByUserAndSystem_(2, 7)))
+        Finally
+            SqlHelper.ExecuteNonQuery("DROP TABLE PaPerm; " & String.Format(Table, ""), Pass)
+        End Try
     End Sub
 
     <Fact>

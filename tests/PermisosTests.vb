@@ -41,5 +41,8 @@ Public Class PermisosTests
         list.RemoveAt(0)
         Assert.Equal(-1, list.GetIndexByID_(3))
         Assert.Equal(1, list.Count)
+        ' An empty entry that cannot be read is no match.
+        list(0) = Nothing
+        Assert.Equal(-1, list.GetIndexByID_(7))
     End Sub
 End Class

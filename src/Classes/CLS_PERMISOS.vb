@@ -57,34 +57,36 @@ Public Class CLS_PERMISOS
     ''' </summary>
     Public Function Save(ByVal UserID As Integer) As Integer
         Try
-            'PRIMERO BORRAMOS TODOS LOS PERMISOS DEL SISTEMA DE ESE USUARIOS
-            Dim Res As Integer = DataAccess.SqlHelper.ExecuteNonQuery("Delete from PaPerm " + _
-                                    "Where CmIdSist = " + Integer.Parse(Sistema).ToString() + " and IDUSUARIO = " + UserID.ToString(), [GLOBAL].CONFIG.CONN_STRING_PASS)
+            Using Transaccion As New DataAccess.CLS_SqlCommandWithTransaction([GLOBAL].CONFIG.CONN_STRING_PASS)
+                'PRIMERO BORRAMOS TODOS LOS PERMISOS DEL SISTEMA DE ESE USUARIOS
+                Dim Res As Integer = Transaccion.ExecuteNonQuery("Delete from PaPerm " + _
+                                        "Where CmIdSist = " + Integer.Parse(Sistema).ToString() + " and IDUSUARIO = " + UserID.ToString())
 
-            ' Deleting first keeps a flag from being inserted twice and removes flags that are now
-            ' False.
-            Dim i As Integer
-            ' Only indexes 0 to 99 are written, so the flag at index 100 is not stored.
-            For i = 0 To 99
-                'VERIFICAMOS SI TIENE EL PREMISO
-                If Permiso(i) = True Then
-                    ' Column order is user id, subsystem id, flag index. It follows the table's
-                    ' column order because no column list is given.
-                    Dim Res2 As Integer = DataAccess.SqlHelper.ExecuteNonQuery("Insert into PaPerm " + _
-                                        "VALUES  ( '" + UserID.ToString() + "'" + _
-                                        ", " + Integer.Parse(Sistema).ToString() + _
-                                        " , " + i.ToString + ")", [GLOBAL].CONFIG.CONN_STRING_PASS)
-                    'SI LLEGO AQUI SIGNIFICA QUE SI SE PUDO INSERTAR EL PERMISO
-                    Res = Res2
-                End If
-            Next
-            ' This is the row count of the last insert. If no flag is True, it is the count from
-            ' the delete (0 when the user had no rows).
-            Return Res
+                ' Deleting first keeps a flag from being inserted twice and removes flags that are now
+                ' False.
+                Dim i As Integer
+                For i = 0 To 100
+                    'VERIFICAMOS SI TIENE EL PREMISO
+                    If Permiso(i) = True Then
+                        ' Column order is user id, subsystem id, flag index. It follows the table's
+                        ' column order because no column list is given.
+                        Dim Res2 As Integer = Transaccion.ExecuteNonQuery("Insert into PaPerm " + _
+                                            "VALUES  ( '" + UserID.ToString() + "'" + _
+                                            ", " + Integer.Parse(Sistema).ToString() + _
+                                            " , " + i.ToString + ")")
+                        'SI LLEGO AQUI SIGNIFICA QUE SI SE PUDO INSERTAR EL PERMISO
+                        Res = Res2
+                    End If
+                Next
+                Transaccion.CommitTransaction()
+                ' This is the row count of the last insert. If no flag is True, it is the count from
+                ' the delete (0 when the user had no rows).
+                Return Res
+            End Using
 
         Catch ex As Exception
-            ' The delete runs as its own statement, so an insert failing here leaves this
-            ' subsystem's earlier rows removed and only some flags written.
+            ' The delete and the inserts share one transaction, so an insert failing here rolls
+            ' the delete back and this subsystem's earlier rows stay.
             System.Windows.Forms.MessageBox.Show("IMPOSIBLE GUARDAR PERMISOS" + vbCrLf + ex.Message)
             Return False
         End Try
@@ -109,23 +111,26 @@ Public Class CLS_PERMISOS
     ''' </summary>
     Public Function SetPermisosPuesto_(ByVal PuestoID As Integer) As Integer
         Try
-            'PRIMERO BORRAMOS TODOS LOS PERMISOS DEL SISTEMA DE ESE USUARIOS
-            Dim Res As Integer = DataAccess.SqlHelper.ExecuteNonQuery("Delete from PaPerm_Pues " + _
-                                    "Where CmIdSist = " + Integer.Parse(Sistema).ToString() + " and ID_PUES = " + PuestoID.ToString(), [GLOBAL].CONFIG.CONN_STRING_PASS)
+            Using Transaccion As New DataAccess.CLS_SqlCommandWithTransaction([GLOBAL].CONFIG.CONN_STRING_PASS)
+                'PRIMERO BORRAMOS TODOS LOS PERMISOS DEL SISTEMA DE ESE USUARIOS
+                Dim Res As Integer = Transaccion.ExecuteNonQuery("Delete from PaPerm_Pues " + _
+                                        "Where CmIdSist = " + Integer.Parse(Sistema).ToString() + " and ID_PUES = " + PuestoID.ToString())
 
-            Dim i As Integer
-            For i = 0 To 99
-                'VERIFICAMOS SI TIENE EL PREMISO
-                If Permiso(i) = True Then
-                    Dim Res2 As Integer = DataAccess.SqlHelper.ExecuteNonQuery("Insert into PaPerm_Pues " + _
-                                        "VALUES  ( '" + PuestoID.ToString() + "'" + _
-                                        ", " + Integer.Parse(Sistema).ToString() + _
-                                        " , " + i.ToString + ")", [GLOBAL].CONFIG.CONN_STRING_PASS)
-                    'SI LLEGO AQUI SIGNIFICA QUE SI SE PUDO INSERTAR EL PERMISO
-                    Res = Res2
-                End If
-            Next
-            Return Res
+                Dim i As Integer
+                For i = 0 To 100
+                    'VERIFICAMOS SI TIENE EL PREMISO
+                    If Permiso(i) = True Then
+                        Dim Res2 As Integer = Transaccion.ExecuteNonQuery("Insert into PaPerm_Pues " + _
+                                            "VALUES  ( '" + PuestoID.ToString() + "'" + _
+                                            ", " + Integer.Parse(Sistema).ToString() + _
+                                            " , " + i.ToString + ")")
+                        'SI LLEGO AQUI SIGNIFICA QUE SI SE PUDO INSERTAR EL PERMISO
+                        Res = Res2
+                    End If
+                Next
+                Transaccion.CommitTransaction()
+                Return Res
+            End Using
 
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("IMPOSIBLE GUARDAR PERMISOS" + vbCrLf + ex.Message)
@@ -138,23 +143,26 @@ Public Class CLS_PERMISOS
     ''' </summary>
     Public Function SetPermGroup_(ByVal GroupID As Integer) As Integer
         Try
-            'PRIMERO BORRAMOS TODOS LOS PERMISOS DEL SISTEMA DE ESE USUARIOS
-            Dim Res As Integer = DataAccess.SqlHelper.ExecuteNonQuery("Delete from PaPermGroup " + _
-                                    "Where CmIdSist = " + Integer.Parse(Sistema).ToString() + " and cmGroupId = " + GroupID.ToString(), [GLOBAL].CONFIG.CONN_STRING_PASS)
+            Using Transaccion As New DataAccess.CLS_SqlCommandWithTransaction([GLOBAL].CONFIG.CONN_STRING_PASS)
+                'PRIMERO BORRAMOS TODOS LOS PERMISOS DEL SISTEMA DE ESE USUARIOS
+                Dim Res As Integer = Transaccion.ExecuteNonQuery("Delete from PaPermGroup " + _
+                                        "Where CmIdSist = " + Integer.Parse(Sistema).ToString() + " and cmGroupId = " + GroupID.ToString())
 
-            Dim i As Integer
-            For i = 0 To 99
-                'VERIFICAMOS SI TIENE EL PREMISO
-                If Permiso(i) = True Then
-                    Dim Res2 As Integer = DataAccess.SqlHelper.ExecuteNonQuery("Insert into PaPermGroup " + _
-                                        "VALUES  ( '" + GroupID.ToString() + "'" + _
-                                        ", " + Integer.Parse(Sistema).ToString() + _
-                                        " , " + i.ToString + ")", [GLOBAL].CONFIG.CONN_STRING_PASS)
-                    'SI LLEGO AQUI SIGNIFICA QUE SI SE PUDO INSERTAR EL PERMISO
-                    Res = Res2
-                End If
-            Next
-            Return Res
+                Dim i As Integer
+                For i = 0 To 100
+                    'VERIFICAMOS SI TIENE EL PREMISO
+                    If Permiso(i) = True Then
+                        Dim Res2 As Integer = Transaccion.ExecuteNonQuery("Insert into PaPermGroup " + _
+                                            "VALUES  ( '" + GroupID.ToString() + "'" + _
+                                            ", " + Integer.Parse(Sistema).ToString() + _
+                                            " , " + i.ToString + ")")
+                        'SI LLEGO AQUI SIGNIFICA QUE SI SE PUDO INSERTAR EL PERMISO
+                        Res = Res2
+                    End If
+                Next
+                Transaccion.CommitTransaction()
+                Return Res
+            End Using
 
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("IMPOSIBLE GUARDAR PERMISOS" + vbCrLf + ex.Message)
@@ -185,22 +193,25 @@ Public Class CLS_PERMISOS
     ''' </summary>
     Public Function SavePermisos(ByVal UserID As Integer, ByVal ConexionStringsP As String) As Integer
         Try
-            Dim Res As Integer = DataAccess.SqlHelper.ExecuteNonQuery("Delete from PaPerm " + _
-                                    "Where CmIdSist = " + Integer.Parse(Sistema).ToString() + " and IDUSUARIO = " + UserID.ToString(), ConexionStringsP)
+            Using Transaccion As New DataAccess.CLS_SqlCommandWithTransaction(ConexionStringsP)
+                Dim Res As Integer = Transaccion.ExecuteNonQuery("Delete from PaPerm " + _
+                                        "Where CmIdSist = " + Integer.Parse(Sistema).ToString() + " and IDUSUARIO = " + UserID.ToString())
 
-            Dim i As Integer
-            For i = 0 To 99
-                'VERIFICAMOS SI TIENE EL PREMISO
-                If Permiso(i) = True Then
-                    Dim Res2 As Integer = DataAccess.SqlHelper.ExecuteNonQuery("Insert into PaPerm " + _
-                                        "VALUES  ( '" + UserID.ToString() + "'" + _
-                                        ", " + Integer.Parse(Sistema).ToString() + _
-                                        " , " + i.ToString + ")", ConexionStringsP)
-                    'SI LLEGO AQUI SIGNIFICA QUE SI SE PUDO INSERTAR EL PERMISO
-                    Res = Res2
-                End If
-            Next
-            Return Res
+                Dim i As Integer
+                For i = 0 To 100
+                    'VERIFICAMOS SI TIENE EL PREMISO
+                    If Permiso(i) = True Then
+                        Dim Res2 As Integer = Transaccion.ExecuteNonQuery("Insert into PaPerm " + _
+                                            "VALUES  ( '" + UserID.ToString() + "'" + _
+                                            ", " + Integer.Parse(Sistema).ToString() + _
+                                            " , " + i.ToString + ")")
+                        'SI LLEGO AQUI SIGNIFICA QUE SI SE PUDO INSERTAR EL PERMISO
+                        Res = Res2
+                    End If
+                Next
+                Transaccion.CommitTransaction()
+                Return Res
+            End Using
 
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("IMPOSIBLE GUARDAR PERMISOS" + vbCrLf + ex.Message)

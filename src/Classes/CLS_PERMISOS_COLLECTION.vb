@@ -86,7 +86,7 @@ Public Class CLS_PERMISOS_COLLECTION
             Next
             Return nIndex
         Catch ex As Exception
-
+            Return nIndex
         End Try
     End Function
 

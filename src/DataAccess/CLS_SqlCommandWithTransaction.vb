@@ -28,6 +28,7 @@ Public Class CLS_SqlCommandWithTransaction
             Me.Connection.Open()
             Me.Transaction = Me.Connection.BeginTransaction(IsolationLevel.ReadCommitted)
         Catch ex As Exception
+            If Me.Connection IsNot Nothing Then Me.Connection.Dispose()
             Dim s As String = String.Format("Fehler: {0}", ex.Message)
             Console.WriteLine(s)
             Throw New Exception(s)

@@ -32,7 +32,7 @@ Namespace DataAccess
 
             'When we have the database name in the connectionstring as a property
             If Not sqlbuilder Is Nothing Then DatabaseName = sqlbuilder.InitialCatalog
-            If Not DatabaseName Is Nothing Then
+            If Not String.IsNullOrEmpty(DatabaseName) Then
                 If _CHKConnections.ConnectionEbook.ConnectionString.Contains(DatabaseName) Then
                     Return New System.Tuple(Of SqlConnection, SqlTransaction)(_CHKConnections.ConnectionEbook, _CHKConnections.TransactionEbook)
                 ElseIf _CHKConnections.ConnectionEstuder.ConnectionString.Contains(DatabaseName) Then
@@ -72,7 +72,7 @@ Namespace DataAccess
                     Throw New Exception(p.a(-863869182))
                 End If
 
-                If _CHKConnections IsNot Nothing Then
+                If _CHKConnections IsNot Nothing AndAlso GetCHKConnections(ConnectionString) IsNot Nothing Then
                     Dim conn As System.Tuple(Of SqlConnection, SqlTransaction) = GetCHKConnections(ConnectionString)
                     If Not conn Is Nothing Then
                         Dim ds As New DataTable
@@ -88,25 +88,26 @@ Namespace DataAccess
                 Else
 
                     Dim ds As New DataTable
-                    Dim Connection As New SqlConnection(ConnectionString)
-                    Connection.Open()
-                    Dim Command As New SqlCommand(SelectStatement, Connection)
-                    Command.CommandTimeout = CommandTimeout
-                    If Parameters IsNot Nothing Then
-                        Call AddSqlParameters(Command, Parameters)
-                    End If
-                    Dim da As New SqlDataAdapter(Command)
-                    da.Fill(ds)
-                    Connection.Close()
-                    If Not Connection Is Nothing Then
-                        Connection.Dispose()
-                    End If
-                    If Not Command Is Nothing Then
-                        Command.Dispose()
-                    End If
-                    If Not da Is Nothing Then
-                        da.Dispose()
-                    End If
+                    Using Connection As New SqlConnection(ConnectionString)
+                        Connection.Open()
+                        Dim Command As New SqlCommand(SelectStatement, Connection)
+                        Command.CommandTimeout = CommandTimeout
+                        If Parameters IsNot Nothing Then
+                            Call AddSqlParameters(Command, Parameters)
+                        End If
+                        Dim da As New SqlDataAdapter(Command)
+                        da.Fill(ds)
+                        Connection.Close()
+                        If Not Connection Is Nothing Then
+                            Connection.Dispose()
+                        End If
+                        If Not Command Is Nothing Then
+                            Command.Dispose()
+                        End If
+                        If Not da Is Nothing Then
+                            da.Dispose()
+                        End If
+                    End Using
                     Return ds
                 End If
 
@@ -227,7 +228,7 @@ Namespace DataAccess
                 If String.IsNullOrEmpty(Query) Then Throw New ArgumentException(p.a(-863870767))
                 If String.IsNullOrEmpty(Connectionstring) Then Throw New ArgumentException(p.a(-863870723))
 
-                If _CHKConnections IsNot Nothing Then
+                If _CHKConnections IsNot Nothing AndAlso GetCHKConnections(Connectionstring) IsNot Nothing Then
                     Dim conn As System.Tuple(Of SqlConnection, SqlTransaction) = GetCHKConnections(Connectionstring)
                     If Not conn Is Nothing Then
                         Return ExecuteNonQuery(Query, conn.Item1, conn.Item2)
@@ -273,7 +274,7 @@ Namespace DataAccess
             Try
                 If Not String.IsNullOrEmpty(Query) AndAlso Not String.IsNullOrEmpty(Connectionstring) Then
 
-                    If _CHKConnections IsNot Nothing Then
+                    If _CHKConnections IsNot Nothing AndAlso GetCHKConnections(Connectionstring) IsNot Nothing Then
                         Dim conn As System.Tuple(Of SqlConnection, SqlTransaction) = GetCHKConnections(Connectionstring)
                         If Not conn Is Nothing Then
                             Return ExecuteNonQuery(Query, conn.Item1, conn.Item2, Timeout)
@@ -301,7 +302,7 @@ Namespace DataAccess
         Public Shared Function ExecuteNonQuery(cmd As SqlCommand, Connectionstring As String) As Integer
             Try
                 If cmd IsNot Nothing Then
-                    If _CHKConnections IsNot Nothing Then
+                    If _CHKConnections IsNot Nothing AndAlso GetCHKConnections(Connectionstring) IsNot Nothing Then
                         Dim conn As System.Tuple(Of SqlConnection, SqlTransaction) = GetCHKConnections(Connectionstring)
                         If Not conn Is Nothing Then
                             cmd.Connection = conn.Item1
@@ -335,7 +336,7 @@ Namespace DataAccess
                 If Not String.IsNullOrEmpty(Query) AndAlso Not String.IsNullOrEmpty(Connectionstring) Then
 
 
-                    If _CHKConnections IsNot Nothing Then
+                    If _CHKConnections IsNot Nothing AndAlso GetCHKConnections(Connectionstring) IsNot Nothing Then
                         Dim conn As System.Tuple(Of SqlConnection, SqlTransaction) = GetCHKConnections(Connectionstring)
                         If Not conn Is Nothing Then
                             Return ExecuteScalar(Query, conn.Item1, conn.Item2)
@@ -363,7 +364,7 @@ Namespace DataAccess
         Public Shared Function ExecuteScalar(cmd As SqlCommand, Connectionstring As String) As Object
             Try
                 If cmd IsNot Nothing Then
-                    If _CHKConnections IsNot Nothing Then
+                    If _CHKConnections IsNot Nothing AndAlso GetCHKConnections(Connectionstring) IsNot Nothing Then
                         Dim conn As System.Tuple(Of SqlConnection, SqlTransaction) = GetCHKConnections(Connectionstring)
                         If Not conn Is Nothing Then
                             cmd.Connection = conn.Item1
@@ -411,7 +412,7 @@ Namespace DataAccess
         Public Shared Function ExecuteReader(Query As String, Connectionstring As String, CommandTimeout As Integer) As SqlDataReader
             Try
                 If Not String.IsNullOrEmpty(Query) AndAlso Not String.IsNullOrEmpty(Connectionstring) Then
-                    If _CHKConnections IsNot Nothing Then
+                    If _CHKConnections IsNot Nothing AndAlso GetCHKConnections(Connectionstring) IsNot Nothing Then
                         Dim conn As System.Tuple(Of SqlConnection, SqlTransaction) = GetCHKConnections(Connectionstring)
                         If Not conn Is Nothing Then
                             Return ExecuteReader(Query, conn.Item1, conn.Item2)
@@ -422,7 +423,12 @@ Namespace DataAccess
                         Using Command As New SqlCommand(Query)
                             Command.Connection = Connection
                             Command.CommandTimeout = CommandTimeout
-                            Return Command.ExecuteReader(CommandBehavior.CloseConnection)
+                            Try
+                                Return Command.ExecuteReader(CommandBehavior.CloseConnection)
+                            Catch
+                                Connection.Dispose()
+                                Throw
+                            End Try
                         End Using
                     End If
                 Else
@@ -467,7 +473,7 @@ Namespace DataAccess
             Try
                 If Not String.IsNullOrEmpty(SPName) AndAlso Not String.IsNullOrEmpty(ConnectionString) Then
                     Dim ds As New DataTable
-                    If _CHKConnections IsNot Nothing Then
+                    If _CHKConnections IsNot Nothing AndAlso GetCHKConnections(ConnectionString) IsNot Nothing Then
                         Dim conn As System.Tuple(Of SqlConnection, SqlTransaction) = GetCHKConnections(ConnectionString)
                         Dim dataAdapter As New SqlDataAdapter(New SqlCommand(SPName, conn.Item1, conn.Item2))
                         With dataAdapter
@@ -518,7 +524,7 @@ Namespace DataAccess
             Try
                 If Not String.IsNullOrEmpty(SPName) AndAlso Not String.IsNullOrEmpty(ConnectionString) Then
                     Dim ds As New DataSet
-                    If _CHKConnections IsNot Nothing Then
+                    If _CHKConnections IsNot Nothing AndAlso GetCHKConnections(ConnectionString) IsNot Nothing Then
                         Dim conn As System.Tuple(Of SqlConnection, SqlTransaction) = GetCHKConnections(ConnectionString)
                         Dim dataAdapter As New SqlDataAdapter(New SqlCommand(SPName, conn.Item1, conn.Item2))
                         With dataAdapter
@@ -651,7 +657,7 @@ Namespace DataAccess
         Public Shared Function GetSchemaTable(SelectStatement As String, ConnectionString As String) As DataTable
             Dim result As DataTable
 
-            If CHKConnections IsNot Nothing Then
+            If CHKConnections IsNot Nothing AndAlso GetCHKConnections(ConnectionString) IsNot Nothing Then
                 Dim connectionCHK As System.Tuple(Of SqlConnection, SqlTransaction) = GetCHKConnections(ConnectionString)
                 If connectionCHK IsNot Nothing Then
                     Using Command As New SqlCommand(SelectStatement, connectionCHK.Item1, connectionCHK.Item2)
@@ -792,7 +798,6 @@ Namespace DataAccess
             Try
                 If ConnectionString IsNot Nothing AndAlso ConnectionString.Trim() <> String.Empty Then
                     Using Connection As New SqlConnection(String.Format(ConnectionString & p.a(-863871525), Timeout))
-                        Connection.ConnectionString = ConnectionString
                         Try
                             Dim msg As String = p.a(-863871495) & Connection.ConnectionTimeout
                             Console.Write(msg)
