@@ -392,8 +392,8 @@ End Function
             Else
                 segs = 1
             End If
-            ' A range is never split into more segments than it has units.
-            If segs > s Then segs = s
+            ' A range is never split into more segments than it has units, and never into fewer than one.
+            If segs > s Then segs = Math.Max(s, 1)
 
             ' CInt rounds half to even. For 10 units in 4 segments, 2.5 becomes 2 units per
             ' segment, and the last segment ends at TDate whatever is left.
@@ -489,12 +489,12 @@ End Function
                 initials(j) = String.Empty
             Next
 
-            ' The target length is one initial per name when NumChars is zero or less, and
-            ' NumChars when that is smaller than the total letter count. Otherwise it is every
-            ' letter.
+            ' The target length is one initial per name when NumChars is zero or less (no more
+            ' than the total letter count), and NumChars when that is smaller than the total letter
+            ' count. Otherwise it is every letter.
             If NumChars <= 0 Then
-                'Return the complete initials
-                idx = n.Length
+                'Return the complete initials (no more than the letters there are)
+                idx = Math.Min(n.Length, idx)
             ElseIf NumChars < idx Then
                 'Trunc the initials 
                 idx = NumChars
@@ -815,6 +815,7 @@ End Function
                     ' The result is whatever SelectedRow holds after the dialog closes. It is
                     ' Nothing for a Nothing or empty table, or when the call fails.
                     FilaR = Fm.SelectedRow
+                    Fm.Dispose()
                 Else
                     MessageBox.Show(p.a(-863889638), p.a(-863863253), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
@@ -838,6 +839,7 @@ End Function
                     Fm.Text = Descripcion
                     Fm.ShowDialog()
                     FilaR = Fm.RowSelected
+                    Fm.Dispose()
                 Else
                     MessageBox.Show(p.a(-863889638), p.a(-863863253), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
@@ -886,6 +888,7 @@ End Function
                     Fm.Titulo4 = Titulo4
                     Fm.ShowDialog()
                     FilaR = Fm.SelectedRow
+                    Fm.Dispose()
                 Else
                     MessageBox.Show(p.a(-863889638), p.a(-863863253), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
@@ -935,6 +938,7 @@ End Function
                     Fm.btnFactura = btnFactura
                     Fm.ShowDialog()
                     FilaR = Fm.SelectedRow
+                    Fm.Dispose()
                 Else
                     MessageBox.Show(p.a(-863889638), p.a(-863863253), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
@@ -957,6 +961,7 @@ End Function
             frmV.FhaCorte = FhaCorte
             frmV.lEsconderVentanaVacia = lEsconderVentanaVacia
             frmV.ShowDialog()
+            frmV.Dispose()
             ' Returns True once the dialog closes, and False after an error.
             Return True
         Catch ex As Exception
@@ -973,6 +978,7 @@ End Function
             Fm.Valor = Value
             Fm.ShowDialog()
             Arr = Fm.Valores
+            Fm.Dispose()
         Catch ex As Exception
             MessageBox.Show(p.a(-863891308) & ex.Message)
         End Try
@@ -1011,6 +1017,7 @@ End Function
             End If
             If ayudaMultiplex IsNot Nothing Then
                 ListaSeleccion = ayudaMultiplex.Seleccion.Trim
+                ayudaMultiplex.Dispose()
             End If
         Catch ex As Exception
             MessageBox.Show(p.a(-863891283) & ex.Message)
@@ -1046,6 +1053,7 @@ End Function
             Fm.ShowDialog()
             Dim Tb As DataTable = Fm.Tabla
             Tbl = Tb
+            Fm.Dispose()
         Catch ex As Exception
             MessageBox.Show(p.a(-863891374) & ex.TargetSite.Name & p.a(-863865634) & ex.Message, p.a(-863836065), MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -1208,6 +1216,7 @@ End Function
                     .userName = USUARIO.Nombre
                     .userLevel = USUARIO.Nivel
                     .ShowDialog()
+                    .Dispose()
                 End With
             End If
         Catch
@@ -1247,6 +1256,7 @@ End Function
                     .userName = USUARIO.Nombre
                     .userLevel = USUARIO.Nivel
                     .ShowDialog()
+                    .Dispose()
                 End With
             End If
         Catch

@@ -85,6 +85,7 @@ Public Partial Class CTRL_TOOLHERRAMIENTAS
                     form.ShowDialog()
                 Case 5 'Preguntas
                     Dim frm As New FORMS.Preguntas()
+                    form = frm
                     frm.userInitials = gUsuario.Iniciales
                     frm.userName = gUsuario.Nombre
                     frm.userLevel = gUsuario.Nivel
@@ -129,6 +130,7 @@ Public Partial Class CTRL_TOOLHERRAMIENTAS
 
             ' The click handler does not return until the agenda program exits.
             processAgenda.WaitForExit()
+            processAgenda.Dispose()
         Else
             MessageBox.Show("La Aplicacion indicada no se encuentra.", "Información")
 
