@@ -54,7 +54,6 @@ Namespace BusinessLayer
 
 		Private ReadOnly _client As New LORVAVEX.EVRERA.TcpSocket.CLS_Client
 		Private ReadOnly _clientInfo As Client_Info
-		Private _connecting As Boolean = _client.Connecting
 
 		''' <summary>
 		''' Crea un nuevo objeto ServerZero

@@ -97,10 +97,6 @@ Namespace DataAccess
                         End If
                         Dim da As New SqlDataAdapter(Command)
                         da.Fill(ds)
-                        Connection.Close()
-                        If Not Connection Is Nothing Then
-                            Connection.Dispose()
-                        End If
                         If Not Command Is Nothing Then
                             Command.Dispose()
                         End If
