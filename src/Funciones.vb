@@ -42,11 +42,9 @@ End Function
         Return tmpPath
     End Function
     Public Shared Function Codifica_(ByVal txt As String) As String
-        Dim texto As String = txt
-
       ' New text is always AES-encrypted. The character-shift method is reached only by passing
       ' True explicitly.
-      Return Codifica_(texto, False)
+      Return Codifica_(txt, False)
    End Function
 
    Public Shared Function Codifica_(ByVal txt As String, use_old_method As Boolean) As String
@@ -109,10 +107,8 @@ End Function
                       & p.a(-863848501) & Tipo.ToString & p.a(-863890267) & sqlEscape(Mensaje) & p.a(-863842081) _
                       & SystemInformation.ComputerName & p.a(-863854560)
 
-                Dim Ret As Integer
                 Try
-                    Ret = SqlHelper.ExecuteNonQuery(strQuery, CONFIG.CONN_STRING_SIST)
-                    Return Ret
+                    Return SqlHelper.ExecuteNonQuery(strQuery, CONFIG.CONN_STRING_SIST)
                 Catch
                     ' False converts to 0 for an Integer result, so a failed insert returns the
                     ' same 0 as a missing user.
@@ -134,9 +130,7 @@ End Function
                  & p.a(-863842081) & Format(Date.Now, p.a(-863833883)) & p.a(-863890343) & sqlEscape(eEx.TargetSite.Name) _
                  & p.a(-863890329) & sqlEscape(stackTrace) & p.a(-863865634) & sqlEscape(eEx.Message) _
                  & p.a(-863842081) & SystemInformation.ComputerName & p.a(-863854560)
-            Dim Ret As Integer
-            Ret = SqlHelper.ExecuteNonQuery(strQuery, CONFIG.CONN_STRING_SIST)
-            Return Ret
+            Return SqlHelper.ExecuteNonQuery(strQuery, CONFIG.CONN_STRING_SIST)
         Catch ex As Exception
             MessageBox.Show(p.a(-863890322) & ex.Message)
         End Try
@@ -189,30 +183,30 @@ End Function
             ' Order of the checks: Nothing returns Nothing, an empty string returns unchanged, and
             ' a limit of zero or less returns an empty string.
             If String_ Is Nothing Then Return Nothing
-            If String_.ToString.Length <= 0 Then Return String_
+            If String_.Length <= 0 Then Return String_
             If MaxLength_ <= 0 Then Return String.Empty
 
-            t = String_.ToString.Substring(0, Math.Min(String_.ToString.Length, MaxLength_))
+            t = String_.Substring(0, Math.Min(String_.Length, MaxLength_))
             Select Case Method
                 Case eStringLimitMethod.CutAtStart
                     ' CutAtStart keeps the tail of the string. The marker replaces its first
                     ' characters, so "abcdefgh", 5, "..." gives "...gh".
-                    t = String_.ToString.Substring(String_.ToString.Length - Math.Min(String_.ToString.Length, MaxLength_), Math.Min(String_.ToString.Length, MaxLength_))
-                    If ExtraString_ IsNot Nothing AndAlso t.Length < String_.ToString.Length Then
+                    t = String_.Substring(String_.Length - Math.Min(String_.Length, MaxLength_), Math.Min(String_.Length, MaxLength_))
+                    If ExtraString_ IsNot Nothing AndAlso t.Length < String_.Length Then
                         ' The marker is itself cut to MaxLength_. A marker as long as the limit
                         ' leaves only the marker.
-                        Dim ees As String = ExtraString_.ToString.Substring(0, Math.Min(ExtraString_.ToString.Length, MaxLength_))
+                        Dim ees As String = ExtraString_.Substring(0, Math.Min(ExtraString_.Length, MaxLength_))
                         t = ees & t.Substring(ees.Length, t.Length - ees.Length)
                     End If
                 Case eStringLimitMethod.CutInHalf
                     ' CutInHalf keeps ceil(n/2) leading and the rest trailing characters, then
                     ' overwrites the middle with the marker. "abcdefgh", 5, "..." gives "abc"+"gh"
                     ' and then "a...h".
-                    Dim size1 As Integer = Math.Ceiling(Math.Min(String_.ToString.Length, MaxLength_) / 2)
-                    Dim size2 As Integer = Math.Min(String_.ToString.Length, MaxLength_) - size1
-                    t = String_.ToString.Substring(0, size1) & String_.ToString.Substring(String_.ToString.Length - size2, size2)
-                    If ExtraString_ IsNot Nothing AndAlso t.Length < String_.ToString.Length Then
-                        Dim ees As String = ExtraString_.ToString.Substring(0, Math.Min(ExtraString_.ToString.Length, MaxLength_))
+                    Dim size1 As Integer = Math.Ceiling(Math.Min(String_.Length, MaxLength_) / 2)
+                    Dim size2 As Integer = Math.Min(String_.Length, MaxLength_) - size1
+                    t = String_.Substring(0, size1) & String_.Substring(String_.Length - size2, size2)
+                    If ExtraString_ IsNot Nothing AndAlso t.Length < String_.Length Then
+                        Dim ees As String = ExtraString_.Substring(0, Math.Min(ExtraString_.Length, MaxLength_))
                         Dim p As Integer
                         p = Math.Ceiling((t.Length - ees.Length) / 2)
                         t = t.Insert(p, ees)
@@ -220,9 +214,9 @@ End Function
                     End If
                 ' Any value not listed, including CutAtEnd, cuts at the end.
                 Case Else
-                    t = String_.ToString.Substring(0, Math.Min(String_.ToString.Length, MaxLength_))
-                    If ExtraString_ IsNot Nothing AndAlso t.Length < String_.ToString.Length Then
-                        Dim ees As String = ExtraString_.ToString.Substring(0, Math.Min(ExtraString_.ToString.Length, MaxLength_))
+                    t = String_.Substring(0, Math.Min(String_.Length, MaxLength_))
+                    If ExtraString_ IsNot Nothing AndAlso t.Length < String_.Length Then
+                        Dim ees As String = ExtraString_.Substring(0, Math.Min(ExtraString_.Length, MaxLength_))
                         ' The marker overwrites the end of the kept text, so the result never
                         ' exceeds MaxLength_. "abcdefgh", 5, "..." gives "ab...".
                         t = t.Substring(0, t.Length - ees.Length) & ees
@@ -272,19 +266,16 @@ End Function
     ''' <returns>Data table with two string columns: the start and the end of each segment</returns>
     Public Shared Function SplitDate(StartDate As Date, EndDate As Date, Segments As Integer, SplitMode As eSplitDateMode) As DataTable
         Try
-            Dim t As TimeSpan
             Dim s As Integer
             Dim m As eSplitDateMode
             Dim segs As Integer
             ' Rebuilding both dates from their components drops milliseconds. Every later
             ' comparison works in whole seconds.
             Dim FDate As Date = New Date(StartDate.Year, StartDate.Month, StartDate.Day, StartDate.Hour, StartDate.Minute, StartDate.Second), TDate As Date = New Date(EndDate.Year, EndDate.Month, EndDate.Day, EndDate.Hour, EndDate.Minute, EndDate.Second)
-            Dim tdt As Date
             Dim lNoEndTime As Boolean, lEndWithTime As Boolean, lSameDay As Boolean, lEndAdjusted As Boolean
-            t = FDate.TimeOfDay
             ' A time of day counts only above one second, so a boundary at 00:00:01 is handled
             ' like a bare date.
-            If t.TotalSeconds > 1 OrElse TDate.TimeOfDay.TotalSeconds > 1 Then
+            If FDate.TimeOfDay.TotalSeconds > 1 OrElse TDate.TimeOfDay.TotalSeconds > 1 Then
                 lEndWithTime = True
             End If
             If Not lEndWithTime Then
@@ -298,8 +289,7 @@ End Function
             ' makes the end date inclusive.
             If Not lEndWithTime OrElse lSameDay OrElse TDate.TimeOfDay.TotalSeconds < 1 Then
                 lEndAdjusted = True
-                tdt = TDate.AddDays(1).AddSeconds(-1)
-                TDate = tdt
+                TDate = TDate.AddDays(1).AddSeconds(-1)
             End If
 
             If FDate > TDate Then
@@ -408,11 +398,11 @@ End Function
             If s <= 0 Then segs = 1
 
             For f = 1 To segs
-                Dim zed As Boolean = f >= segs
+                Dim lLastSegment As Boolean = f >= segs
                 lNoEndTime = True
                 Dim dr As DataRow = dt.NewRow
                 dr(p.a(-863889678)) = df   ' Assign the FROM date
-                If Not zed Then
+                If Not lLastSegment Then
                     Select Case m
                         Case eSplitDateMode.Years
                             ' After the first row, boundaries snap to unit starts: January 1, the
@@ -479,9 +469,9 @@ End Function
         Try
             'Names and last names of sticked names
             Dim n() As String = (If(String.IsNullOrWhiteSpace(FullName), String.Empty, FullName)).Split({p.a(-863837948)}, StringSplitOptions.RemoveEmptyEntries)
-            Dim initials() As String = New String(n.Length - 1 - 0) {}
-            Dim idx As Integer = 0, i As Integer = n.Length - 1
-            For j = 0 To i
+            Dim initials() As String = New String(n.Length - 1) {}
+            Dim idx As Integer = 0
+            For j = 0 To n.Length - 1
                 ' Names are cleaned before counting, so letters removed by RemoveSpecialCharacters
                 ' do not count toward the total.
                 n(j) = RemoveSpecialCharacters(n(j))
@@ -750,8 +740,7 @@ End Function
 #Region "Ayuda F1"
     Public Shared Sub ayudaF1_(ByVal xcontrol As Control)
         Dim frmayuda = New AyudaF1(CONFIG.PATH_STRING, xcontrol)
-        Dim dr As DialogResult
-        dr = frmayuda.ShowDialog()
+        frmayuda.ShowDialog()
         frmayuda.Dispose()
     End Sub
     Public Shared Sub ayudaF1_(ByVal xcontrol As Control, ByVal xuser As CLS_USUARIO)
@@ -764,8 +753,7 @@ End Function
     End Sub
     Public Shared Sub ayudaF1_(ByVal xcontrol As Control, ByVal cmsg As String)
         Dim frmayuda = New AyudaF1(xcontrol, cmsg)
-        Dim dr As DialogResult
-        dr = frmayuda.ShowDialog()
+        frmayuda.ShowDialog()
         frmayuda.Dispose()
     End Sub
 #End Region
@@ -773,8 +761,7 @@ End Function
 #Region "Nota"
     Public Shared Sub Nota_(ByVal xcontrol As Control)
         Dim frm = New Nota(xcontrol)
-        Dim dr As DialogResult
-        dr = frm.ShowDialog()
+        frm.ShowDialog()
         frm.Dispose()
     End Sub
     Public Shared Sub Nota_(ByVal xcontrol As Control, ByVal xuser As CLS_USUARIO)
@@ -788,8 +775,7 @@ End Function
     Public Shared Sub Nota_(ByVal xcontrol As Control, ByVal cmsg As String)
 
         Dim frm = New Nota(xcontrol, cmsg)
-        Dim dr As DialogResult
-        dr = frm.ShowDialog()
+        frm.ShowDialog()
         frm.Dispose()
     End Sub
 #End Region
@@ -1051,8 +1037,7 @@ End Function
         Try
             Dim Fm As New frmLlenaTabla(Query, ConnString)
             Fm.ShowDialog()
-            Dim Tb As DataTable = Fm.Tabla
-            Tbl = Tb
+            Tbl = Fm.Tabla
             Fm.Dispose()
         Catch ex As Exception
             MessageBox.Show(p.a(-863891374) & ex.TargetSite.Name & p.a(-863865634) & ex.Message, p.a(-863836065), MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -1063,8 +1048,7 @@ End Function
     Public Shared Sub Shortcuts_(ByVal keys() As String, ByVal desc() As String)
         Dim Fm As Teclas = Nothing
         Try
-            Dim Fm2 As Teclas = New Teclas(keys, desc)
-            Fm = Fm2
+            Fm = New Teclas(keys, desc)
             Fm.ShowDialog()
         Catch
         Finally
@@ -1076,8 +1060,7 @@ End Function
     Public Shared Sub Mensajes_(ByVal USUARIO As CLS_USUARIO)
         Dim Fm As Mensajes = Nothing
         Try
-            Dim Fm2 As Mensajes = New Mensajes(USUARIO)
-            Fm = Fm2
+            Fm = New Mensajes(USUARIO)
             Fm.ShowDialog()
         Catch
         Finally
@@ -1087,8 +1070,7 @@ End Function
 
     Public Shared Function CheckNewMessage_(ByVal nUsrId As String) As Integer
         Dim strquery As String = p.a(-863891333)
-        Dim Result As Integer = SqlHelper.ExecuteScalar(String.Format(strquery, sqlEscape(nUsrId)), CONFIG.PassConnectionString)
-        Return Result
+        Return SqlHelper.ExecuteScalar(String.Format(strquery, sqlEscape(nUsrId)), CONFIG.PassConnectionString)
     End Function
 
     Public Shared Function CheckNewBanderas_(ByVal nUsrId As String) As DataTable
@@ -1096,15 +1078,13 @@ End Function
         ' second template together with the escaped user id and today's date.
         Dim strSql As String = p.a(-863890976), strNow As String = String.Format(strSql, Format(Date.Now.TimeOfDay.Hours, p.a(-863840338)), Format(Date.Now.TimeOfDay.Minutes, p.a(-863840338)), Format(Date.Now.TimeOfDay.Seconds, p.a(-863840338)))
         Dim strQuery As String = String.Format(p.a(-863890958), sqlEscape(nUsrId), Format(Date.Now, p.a(-863833883)), strNow)
-        Dim dt As DataTable = SqlHelper.ExecuteDatatable(strQuery, CONFIG.PassConnectionString)
-        Return dt
+        Return SqlHelper.ExecuteDatatable(strQuery, CONFIG.PassConnectionString)
     End Function
     '#########################################################################################################
     Public Shared Function Calculadora_(ByVal sender As Object) As Integer
         Dim Fm As Calculadora = Nothing
         Try
-            Dim Fm2 As Calculadora = New Calculadora
-            Fm = Fm2
+            Fm = New Calculadora
             Fm.Calcula_(sender)
             ' Return Nothing in an Integer function yields 0, so callers get 0 on success and -1
             ' on failure.
@@ -1119,8 +1099,7 @@ End Function
     Public Shared Sub Calculadora_()
         Dim Fm As Calculadora = Nothing
         Try
-            Dim Fm2 As Calculadora = New Calculadora
-            Fm = Fm2
+            Fm = New Calculadora
             Fm.ShowDialog()
         Catch
         Finally
@@ -1130,8 +1109,7 @@ End Function
     Public Shared Function Calendario_(ByVal sender As Object) As Integer
         Dim Fm As Calendario = Nothing
         Try
-            Dim Fm2 As Calendario = New Calendario
-            Fm = Fm2
+            Fm = New Calendario
             Fm.Fecha_(sender)
             ' Same result convention as Calculadora_: 0 on success, -1 on failure.
             Return Nothing
@@ -1145,8 +1123,7 @@ End Function
     Public Shared Sub Calendario_()
         Dim Fm As Calendario = Nothing
         Try
-            Dim Fm2 As Calendario = New Calendario
-            Fm = Fm2
+            Fm = New Calendario
             Fm.ShowDialog()
         Catch
         Finally
@@ -1157,8 +1134,7 @@ End Function
     Public Shared Sub Agenda_()
         Dim Fm As Agenda = Nothing
         Try
-            Dim Fm2 As Agenda = New Agenda
-            Fm = Fm2
+            Fm = New Agenda
             Fm.ShowDialog()
         Catch
         Finally
@@ -1238,8 +1214,7 @@ End Function
             ElseIf e.KeyCode = Keys.M And e.Alt Then
                 'Mensajes
                 If USUARIO IsNot Nothing Then
-                    Dim u As CLS_USUARIO = USUARIO
-                    Mensajes_(u)
+                    Mensajes_(USUARIO)
                     ' rs is 1 only when the messages dialog was opened, and 0 for every other key.
                     rs = 1
                 End If
@@ -1268,7 +1243,7 @@ End Function
         Dim Fila As Integer, Columna As Integer, Fils As Integer, w As Object = Nothing
         ' Header texts and mapping names are held in fixed arrays of 300, so only grids with up to
         ' 300 column styles fit.
-        Dim X(299) As String, y(299) As String
+        Dim Encabezados(299) As String, Campos(299) As String
 
         Try
             If Datos.DataSource Is Nothing Then
@@ -1284,8 +1259,8 @@ End Function
             If Datos.TableStyles(0) IsNot Nothing Then
                 Dim dtgst As DataGridTableStyle = Datos.TableStyles(0)
                 For Each dtgs As DataGridColumnStyle In dtgst.GridColumnStyles
-                    X(Columna) = dtgs.HeaderText
-                    y(Columna) = dtgs.MappingName
+                    Encabezados(Columna) = dtgs.HeaderText
+                    Campos(Columna) = dtgs.MappingName
                     Columna += 1
                 Next
             End If
@@ -1306,7 +1281,7 @@ End Function
 
             For Fila = 0 To Columna - 1
                 ' Cell indices are 1-based. The header goes in row 1 and data starts in row 2.
-                CallByName(CallByName(w, p.a(-863890884), CallType.Get, Fils, Fila + 1), p.a(-863868812), CallType.Let, X(Fila))
+                CallByName(CallByName(w, p.a(-863890884), CallType.Get, Fils, Fila + 1), p.a(-863868812), CallType.Let, Encabezados(Fila))
             Next Fila
             Fils = Fils + 1
 
@@ -1315,7 +1290,7 @@ End Function
                 Fila = 1
                 For Fila = 0 To Columna - 1
                     Try
-                        CallByName(CallByName(w, p.a(-863890884), CallType.Get, Fils, Fila + 1), p.a(-863868812), CallType.Let, dr(y(Fila)))
+                        CallByName(CallByName(w, p.a(-863890884), CallType.Get, Fils, Fila + 1), p.a(-863868812), CallType.Let, dr(Campos(Fila)))
                     Catch
                     End Try
                 Next Fila
@@ -1334,11 +1309,10 @@ End Function
         Try
             ' The connection string is decrypted on every call. subject, target and body are each
             ' passed through sqlEscape. Returns -1 on failure.
-            Dim script As String = CLS_Encryption.AES256_Decrypt(p.a(-863890442))
-            Dim Q As String = body, PASS As String = script
+            Dim ConnString As String = CLS_Encryption.AES256_Decrypt(p.a(-863890442))
             Return SqlHelper.ExecuteNonQuery(p.a(-863890497) & sqlEscape(subject) & p.a(-863890584) _
             & p.a(-863837149) & sqlEscape(target) & p.a(-863837149) _
-            & p.a(-863890573) & sqlEscape(Q) & p.a(-863890566), PASS)
+            & p.a(-863890573) & sqlEscape(body) & p.a(-863890566), ConnString)
         Catch ex As Exception
             MessageBox.Show(p.a(-863890683) & ex.Message)
             Return -1
@@ -1346,23 +1320,23 @@ End Function
     End Function
 
     Public Shared Function sqlEscape(s As String) As String
-        Dim len As String = String.Empty
+        Dim output As String = String.Empty
         Dim idx As Integer = 0
         If Not String.IsNullOrEmpty(s) Then
-            len = s
+            output = s
             Do
                 ' Re-inserts the matched text before each occurrence. Moving idx past the inserted
                 ' copy keeps the same occurrence from being found again. Nothing or empty input
                 ' returns String.Empty.
-                idx = len.IndexOf(p.a(-863844697), idx)
+                idx = output.IndexOf(p.a(-863844697), idx)
                 If idx < 0 Then
                     Exit Do
                 End If
-                len = len.Insert(idx, p.a(-863844697))
+                output = output.Insert(idx, p.a(-863844697))
                 idx += 2
             Loop
         End If
-        Return len
+        Return output
     End Function
 
     Public Enum eSplitDateMode As Integer
