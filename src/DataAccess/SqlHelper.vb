@@ -577,7 +577,7 @@ Namespace DataAccess
         Public Shared Function ExecuteStoredProcedure(SPName As String, ParameterValues As Hashtable, OutputParameters As Hashtable, ConnectionString As String, Timeout As Integer) As Object
             Try
                 If Not String.IsNullOrEmpty(SPName) AndAlso Not String.IsNullOrEmpty(ConnectionString) Then
-                    Dim ex As Object = Nothing
+                    Dim result As Object = Nothing
                     Using command As New SqlCommand(SPName)
                         command.CommandType = CommandType.StoredProcedure
                         command.CommandTimeout = Timeout
@@ -601,7 +601,7 @@ Namespace DataAccess
                                 Next
                             End If
                         End If
-                        ex = ExecuteScalar(command, ConnectionString)
+                        result = ExecuteScalar(command, ConnectionString)
                         If OutputParameters IsNot Nothing Then
                             If OutputParameters.Count > 0 Then
                                 For Each p As SqlParameter In command.Parameters
@@ -612,7 +612,7 @@ Namespace DataAccess
                             End If
                         End If
                     End Using
-                    Return ex
+                    Return result
                 Else
                     Throw New Exception(p.a(-863869182))
                 End If
@@ -945,11 +945,11 @@ Namespace DataAccess
         End Function
 
         Public Shared Function DropProcedure(ProcedureName As String) As Boolean
-            Dim i As Integer = ExecuteNonQuery(String.Format(p.a(-863872906), ProcedureName), CONFIG.SystemConnectionString) : Return True
+            ExecuteNonQuery(String.Format(p.a(-863872906), ProcedureName), CONFIG.SystemConnectionString) : Return True
         End Function
 
         Public Shared Function DropFunction(FunctionName As String) As Boolean
-            Dim i As Integer = ExecuteNonQuery(String.Format(p.a(-863872972), FunctionName), CONFIG.SystemConnectionString) : Return True
+            ExecuteNonQuery(String.Format(p.a(-863872972), FunctionName), CONFIG.SystemConnectionString) : Return True
         End Function
 
         Public Shared Function DropTable(TableName As String, ConnectionString As String) As Boolean
