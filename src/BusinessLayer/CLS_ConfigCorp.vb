@@ -169,41 +169,41 @@ Public Class CLS_ConfigCorp
 
     ''' <summary>
     ''' Rebuilds mvarsetup from scratch using the current property values, each passed through
-    ''' GetAttribute. This replaces anything loaded before.
+    ''' EncryptValue. This replaces anything loaded before.
     ''' </summary>
     Public Sub LoadXMLSchema()
         Dim sb As New StringBuilder("<?xml version=""1.0"" encoding=""UTF-8""?>")
         sb.Append("<setup>")
         sb.Append("<system>")
         sb.Append("<database>")
-        sb.AppendFormat("<server value=""{0}"" />", GetAttribute(Server))
-        sb.AppendFormat("<username value=""{0}"" />", GetAttribute(Username))
-        sb.AppendFormat("<password value=""{0}"" />", GetAttribute(Password))
-        sb.AppendFormat("<serverpassword value=""{0}"" />", GetAttribute(ServerPassword))
-        sb.AppendFormat("<usernamepassword value=""{0}"" />", GetAttribute(UsernamePassword))
-        sb.AppendFormat("<passwordpassword value=""{0}"" />", GetAttribute(PasswordPassword))
-        sb.AppendFormat("<serverestuder value=""{0}"" />", GetAttribute(ServerEstuder))
-        sb.AppendFormat("<usernameestuder value=""{0}"" />", GetAttribute(UsernameEstuder))
-        sb.AppendFormat("<passwordestuder value=""{0}"" />", GetAttribute(PasswordEstuder))
-        sb.AppendFormat("<dbsystem value=""{0}"" />", GetAttribute(DbSystem))
-        sb.AppendFormat("<dbpass value=""{0}"" />", GetAttribute(DbPass))
-        sb.AppendFormat("<dbestuder value=""{0}"" />", GetAttribute(DbEstuder))
-        sb.AppendFormat("<licensecode value=""{0}"" />", GetAttribute(LicenseCode))
-        sb.AppendFormat("<projectcode value=""{0}"" />", GetAttribute(ProjectCode))
-        sb.AppendFormat("<projectname value=""{0}"" />", GetAttribute(ProjectName))
-        sb.AppendFormat("<licenseobjectid value=""{0}"" />", GetAttribute(LicenseObjectId))
-        sb.AppendFormat("<licenseserial value=""{0}"" />", GetAttribute(LicenseSerial))
-        sb.AppendFormat("<dbconsoftserver value=""{0}"" />", GetAttribute(DbConsoftServer))
-        sb.AppendFormat("<dbconsoftuser value=""{0}"" />", GetAttribute(DbConsoftUser))
-        sb.AppendFormat("<dbconsoftpassword value=""{0}"" />", GetAttribute(DbConsoftPassword))
-        sb.AppendFormat("<dbconsoftdatabase value=""{0}"" />", GetAttribute(DbConsoftDataBase))
+        sb.AppendFormat("<server value=""{0}"" />", EncryptValue(Server))
+        sb.AppendFormat("<username value=""{0}"" />", EncryptValue(Username))
+        sb.AppendFormat("<password value=""{0}"" />", EncryptValue(Password))
+        sb.AppendFormat("<serverpassword value=""{0}"" />", EncryptValue(ServerPassword))
+        sb.AppendFormat("<usernamepassword value=""{0}"" />", EncryptValue(UsernamePassword))
+        sb.AppendFormat("<passwordpassword value=""{0}"" />", EncryptValue(PasswordPassword))
+        sb.AppendFormat("<serverestuder value=""{0}"" />", EncryptValue(ServerEstuder))
+        sb.AppendFormat("<usernameestuder value=""{0}"" />", EncryptValue(UsernameEstuder))
+        sb.AppendFormat("<passwordestuder value=""{0}"" />", EncryptValue(PasswordEstuder))
+        sb.AppendFormat("<dbsystem value=""{0}"" />", EncryptValue(DbSystem))
+        sb.AppendFormat("<dbpass value=""{0}"" />", EncryptValue(DbPass))
+        sb.AppendFormat("<dbestuder value=""{0}"" />", EncryptValue(DbEstuder))
+        sb.AppendFormat("<licensecode value=""{0}"" />", EncryptValue(LicenseCode))
+        sb.AppendFormat("<projectcode value=""{0}"" />", EncryptValue(ProjectCode))
+        sb.AppendFormat("<projectname value=""{0}"" />", EncryptValue(ProjectName))
+        sb.AppendFormat("<licenseobjectid value=""{0}"" />", EncryptValue(LicenseObjectId))
+        sb.AppendFormat("<licenseserial value=""{0}"" />", EncryptValue(LicenseSerial))
+        sb.AppendFormat("<dbconsoftserver value=""{0}"" />", EncryptValue(DbConsoftServer))
+        sb.AppendFormat("<dbconsoftuser value=""{0}"" />", EncryptValue(DbConsoftUser))
+        sb.AppendFormat("<dbconsoftpassword value=""{0}"" />", EncryptValue(DbConsoftPassword))
+        sb.AppendFormat("<dbconsoftdatabase value=""{0}"" />", EncryptValue(DbConsoftDataBase))
         sb.Append("</database>")
         sb.Append("</system>")
         sb.Append("<license>")
-        sb.AppendFormat("<server value=""{0}"" />", GetAttribute(LicenseServer))
-        sb.AppendFormat("<username value=""{0}"" />", GetAttribute(LicenseUsername))
-        sb.AppendFormat("<password value=""{0}"" />", GetAttribute(LicensePassword))
-        sb.AppendFormat("<database value=""{0}"" />", GetAttribute(DbLicense))
+        sb.AppendFormat("<server value=""{0}"" />", EncryptValue(LicenseServer))
+        sb.AppendFormat("<username value=""{0}"" />", EncryptValue(LicenseUsername))
+        sb.AppendFormat("<password value=""{0}"" />", EncryptValue(LicensePassword))
+        sb.AppendFormat("<database value=""{0}"" />", EncryptValue(DbLicense))
         sb.Append("</license>")
         sb.Append("</setup>")
 
@@ -213,7 +213,7 @@ Public Class CLS_ConfigCorp
 
     ''' <summary>
     ''' defaultValue is returned only when the node is absent. A present but undecryptable value is
-    ''' handled later by GetWriterAttribute.
+    ''' handled later by DecryptValue.
     ''' </summary>
     Private Function GetAttrValue(section As String, key As String, defaultValue As String) As String
         Dim setupNode As XmlNode = mvarsetup.SelectSingleNode(section & "/" & key & "[@value]")
@@ -243,36 +243,36 @@ Public Class CLS_ConfigCorp
     ''' and password. The section path keeps them apart.
     ''' </summary>
     Private Sub SaveProperties()
-        SetAttrValue("/setup/system/database", "server", GetAttribute(Server))
-        SetAttrValue("/setup/system/database", "username", GetAttribute(Username))
-        SetAttrValue("/setup/system/database", "password", GetAttribute(Password))
-        SetAttrValue("/setup/system/database", "dbsystem", GetAttribute(DbSystem))
+        SetAttrValue("/setup/system/database", "server", EncryptValue(Server))
+        SetAttrValue("/setup/system/database", "username", EncryptValue(Username))
+        SetAttrValue("/setup/system/database", "password", EncryptValue(Password))
+        SetAttrValue("/setup/system/database", "dbsystem", EncryptValue(DbSystem))
 
-        SetAttrValue("/setup/system/database", "serverpassword", GetAttribute(ServerPassword))
-        SetAttrValue("/setup/system/database", "usernamepassword", GetAttribute(UsernamePassword))
-        SetAttrValue("/setup/system/database", "passwordpassword", GetAttribute(PasswordPassword))
-        SetAttrValue("/setup/system/database", "dbpass", GetAttribute(DbPass))
+        SetAttrValue("/setup/system/database", "serverpassword", EncryptValue(ServerPassword))
+        SetAttrValue("/setup/system/database", "usernamepassword", EncryptValue(UsernamePassword))
+        SetAttrValue("/setup/system/database", "passwordpassword", EncryptValue(PasswordPassword))
+        SetAttrValue("/setup/system/database", "dbpass", EncryptValue(DbPass))
 
-        SetAttrValue("/setup/system/database", "serverestuder", GetAttribute(ServerEstuder))
-        SetAttrValue("/setup/system/database", "usernameestuder", GetAttribute(UsernameEstuder))
-        SetAttrValue("/setup/system/database", "passwordestuder", GetAttribute(PasswordEstuder))
-        SetAttrValue("/setup/system/database", "dbestuder", GetAttribute(DbEstuder))
+        SetAttrValue("/setup/system/database", "serverestuder", EncryptValue(ServerEstuder))
+        SetAttrValue("/setup/system/database", "usernameestuder", EncryptValue(UsernameEstuder))
+        SetAttrValue("/setup/system/database", "passwordestuder", EncryptValue(PasswordEstuder))
+        SetAttrValue("/setup/system/database", "dbestuder", EncryptValue(DbEstuder))
 
-        SetAttrValue("/setup/system/database", "dbconsoftserver", GetAttribute(DbConsoftServer))
-        SetAttrValue("/setup/system/database", "dbconsoftuser", GetAttribute(DbConsoftUser))
-        SetAttrValue("/setup/system/database", "dbconsoftpassword", GetAttribute(DbConsoftPassword))
-        SetAttrValue("/setup/system/database", "dbconsoftdatabase", GetAttribute(DbConsoftDataBase))
+        SetAttrValue("/setup/system/database", "dbconsoftserver", EncryptValue(DbConsoftServer))
+        SetAttrValue("/setup/system/database", "dbconsoftuser", EncryptValue(DbConsoftUser))
+        SetAttrValue("/setup/system/database", "dbconsoftpassword", EncryptValue(DbConsoftPassword))
+        SetAttrValue("/setup/system/database", "dbconsoftdatabase", EncryptValue(DbConsoftDataBase))
 
-        SetAttrValue("/setup/system/database", "licensecode", GetAttribute(LicenseCode))
-        SetAttrValue("/setup/system/database", "projectcode", GetAttribute(ProjectCode))
-        SetAttrValue("/setup/system/database", "projectname", GetAttribute(ProjectName))
-        SetAttrValue("/setup/system/database", "licenseobjectid", GetAttribute(LicenseObjectId))
-        SetAttrValue("/setup/system/database", "licenseserial", GetAttribute(LicenseSerial))
+        SetAttrValue("/setup/system/database", "licensecode", EncryptValue(LicenseCode))
+        SetAttrValue("/setup/system/database", "projectcode", EncryptValue(ProjectCode))
+        SetAttrValue("/setup/system/database", "projectname", EncryptValue(ProjectName))
+        SetAttrValue("/setup/system/database", "licenseobjectid", EncryptValue(LicenseObjectId))
+        SetAttrValue("/setup/system/database", "licenseserial", EncryptValue(LicenseSerial))
 
-        SetAttrValue("/setup/license", "server", GetAttribute(LicenseServer))
-        SetAttrValue("/setup/license", "username", GetAttribute(LicenseUsername))
-        SetAttrValue("/setup/license", "password", GetAttribute(LicensePassword))
-        SetAttrValue("/setup/license", "database", GetAttribute(DbLicense))
+        SetAttrValue("/setup/license", "server", EncryptValue(LicenseServer))
+        SetAttrValue("/setup/license", "username", EncryptValue(LicenseUsername))
+        SetAttrValue("/setup/license", "password", EncryptValue(LicensePassword))
+        SetAttrValue("/setup/license", "database", EncryptValue(DbLicense))
     End Sub
 
     ''' <summary>
@@ -283,106 +283,106 @@ Public Class CLS_ConfigCorp
         Dim value As String
 
         value = GetAttrValue("/setup/system/database", "server", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         Server = value
 
         value = GetAttrValue("/setup/system/database", "username", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         Username = value
 
         value = GetAttrValue("/setup/system/database", "password", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         Password = value
 
         value = GetAttrValue("/setup/system/database", "dbsystem", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         DbSystem = value
 
         ' Pass
         value = GetAttrValue("/setup/system/database", "serverpassword", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         ServerPassword = value
 
         value = GetAttrValue("/setup/system/database", "usernamepassword", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         UsernamePassword = value
 
         value = GetAttrValue("/setup/system/database", "passwordpassword", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         PasswordPassword = value
 
         value = GetAttrValue("/setup/system/database", "dbpass", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         DbPass = value
 
         ' Estuder
         value = GetAttrValue("/setup/system/database", "serverestuder", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         ServerEstuder = value
 
         value = GetAttrValue("/setup/system/database", "usernameestuder", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         UsernameEstuder = value
 
         value = GetAttrValue("/setup/system/database", "passwordestuder", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         PasswordEstuder = value
 
         value = GetAttrValue("/setup/system/database", "dbestuder", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         DbEstuder = value
 
         value = GetAttrValue("/setup/system/database", "licensecode", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         LicenseCode = value
 
         value = GetAttrValue("/setup/system/database", "projectcode", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         ProjectCode = value
 
         value = GetAttrValue("/setup/system/database", "projectname", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         ProjectName = value
 
         value = GetAttrValue("/setup/system/database", "licenseobjectid", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         LicenseObjectId = value
 
         value = GetAttrValue("/setup/system/database", "licenseserial", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         LicenseSerial = value
 
         ' DbConsoft data
         value = GetAttrValue("/setup/system/database", "dbconsoftserver", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         DbConsoftServer = value
 
         value = GetAttrValue("/setup/system/database", "dbconsoftuser", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         DbConsoftUser = value
 
         value = GetAttrValue("/setup/system/database", "dbconsoftpassword", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         DbConsoftPassword = value
 
         value = GetAttrValue("/setup/system/database", "dbconsoftdatabase", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         DbConsoftDataBase = value
 
         value = GetAttrValue("/setup/license", "server", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         LicenseServer = value
 
         value = GetAttrValue("/setup/license", "username", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         LicenseUsername = value
 
         value = GetAttrValue("/setup/license", "password", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         LicensePassword = value
 
         value = GetAttrValue("/setup/license", "database", String.Empty)
-        value = GetWriterAttribute(value)
+        value = DecryptValue(value)
         DbLicense = value
 
         ' Only these four cached strings are refreshed here. They are not updated when properties
@@ -397,16 +397,15 @@ Public Class CLS_ConfigCorp
     ''' <summary>
     ''' Every value is encrypted before it goes into the XML, including empty ones.
     ''' </summary>
-    Private Function GetAttribute(value As String) As String
+    Private Function EncryptValue(value As String) As String
         Return CLS_Encryption.Encrypt(value)
     End Function
 
-    Private Function GetWriterAttribute(value As String) As String
+    Private Function DecryptValue(value As String) As String
         ' A value that fails to decrypt, such as a hand-edited plain-text entry, becomes an empty
         ' string instead of stopping the whole read.
         Try
-            Dim decrypted As String = CLS_Encryption.Decrypt(value)
-            Return decrypted
+            Return CLS_Encryption.Decrypt(value)
         Catch
             Return String.Empty
         End Try
@@ -416,11 +415,11 @@ Public Class CLS_ConfigCorp
     ''' User and password are inserted verbatim. A semicolon in either would split the connection
     ''' string.
     ''' </summary>
-    Private Shared Function getConnStr(server As String, user As String, password As String, database As String) As Object
+    Private Shared Function getConnStr(server As String, user As String, password As String, database As String) As String
         Return String.Format("Server={0};Database={3};User Id={1};Password={2};", server, user, password, database)
     End Function
 
-    Private Shared Function getConnStr(server As String, database As String) As Object
+    Private Shared Function getConnStr(server As String, database As String) As String
         Return String.Format("Server={0};Database={1};Integrated Security=SSPI;", server, database)
     End Function
 
@@ -433,27 +432,27 @@ Public Class CLS_ConfigCorp
             If Not String.IsNullOrEmpty(Username) Then
                 ' Trim throws on Nothing. Init gives every property an empty default so this holds
                 ' before Read, but callers must not assign Nothing.
-                Return CStr(getConnStr(Server.Trim, Username.Trim, Password.Trim, DbSystem.Trim))
+                Return getConnStr(Server.Trim, Username.Trim, Password.Trim, DbSystem.Trim)
             Else
-                Return CStr(getConnStr(Server.Trim, DbSystem.Trim))
+                Return getConnStr(Server.Trim, DbSystem.Trim)
             End If
         End Get
     End Property
     Public ReadOnly Property PassConnectionString As String
         Get
             If Not String.IsNullOrEmpty(UsernamePassword) Then
-                Return CStr(getConnStr(ServerPassword.Trim, UsernamePassword.Trim, PasswordPassword.Trim, DbPass.Trim))
+                Return getConnStr(ServerPassword.Trim, UsernamePassword.Trim, PasswordPassword.Trim, DbPass.Trim)
             Else
-                Return CStr(getConnStr(ServerPassword.Trim, DbPass.Trim))
+                Return getConnStr(ServerPassword.Trim, DbPass.Trim)
             End If
         End Get
     End Property
     Public ReadOnly Property EstuderConnectionString As String
         Get
             If Not String.IsNullOrEmpty(UsernameEstuder) Then
-                Return CStr(getConnStr(ServerEstuder.Trim, UsernameEstuder.Trim, PasswordEstuder.Trim, DbEstuder.Trim))
+                Return getConnStr(ServerEstuder.Trim, UsernameEstuder.Trim, PasswordEstuder.Trim, DbEstuder.Trim)
             Else
-                Return CStr(getConnStr(ServerEstuder.Trim, DbEstuder.Trim))
+                Return getConnStr(ServerEstuder.Trim, DbEstuder.Trim)
             End If
         End Get
     End Property
@@ -461,9 +460,9 @@ Public Class CLS_ConfigCorp
     Public ReadOnly Property DbConsoftConnectionString As String
         Get
             If Not String.IsNullOrEmpty(DbConsoftUser) Then
-                Return CStr(getConnStr(DbConsoftServer.Trim, DbConsoftUser.Trim, DbConsoftPassword.Trim, DbConsoftDataBase.Trim))
+                Return getConnStr(DbConsoftServer.Trim, DbConsoftUser.Trim, DbConsoftPassword.Trim, DbConsoftDataBase.Trim)
             Else
-                Return CStr(getConnStr(DbConsoftServer.Trim, DbConsoftDataBase.Trim))
+                Return getConnStr(DbConsoftServer.Trim, DbConsoftDataBase.Trim)
             End If
         End Get
     End Property
@@ -473,7 +472,7 @@ Public Class CLS_ConfigCorp
         Get
             ' The licence database always uses SQL Server authentication and has no
             ' integrated-security fallback.
-            Return CStr(getConnStr(LicenseServer.Trim, LicenseUsername.Trim, LicensePassword.Trim, DbLicense.Trim))
+            Return getConnStr(LicenseServer.Trim, LicenseUsername.Trim, LicensePassword.Trim, DbLicense.Trim)
         End Get
     End Property
 

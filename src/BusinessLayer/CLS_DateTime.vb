@@ -61,16 +61,14 @@ Namespace BusinessLayer
         Public Shared MonthArray() As String = System.Enum.GetNames(GetType(eMonthNames))
         Public Shared Function GetMonthName_ESMX(ByVal MonthNumber As Integer) As String
 
-            Dim paso As String = Nothing
+            Dim MonthName As String = Nothing
 
             Try
 
                 ' Numbers outside 1 to 12 return Nothing rather than throwing.
                 If MonthNumber > 0 AndAlso MonthNumber < 13 Then
 
-                    Dim MonthName As String = MonthArray(MonthNumber - 1)
-
-                    paso = MonthName
+                    MonthName = MonthArray(MonthNumber - 1)
                 End If
 
 
@@ -80,7 +78,7 @@ Namespace BusinessLayer
                 Throw New Exception(result)
             End Try
 
-            Return paso
+            Return MonthName
 
         End Function
 
@@ -109,9 +107,7 @@ Namespace BusinessLayer
 
                 ' The date goes to text in the culture's short pattern and is converted back.
                 ' These formats carry no time, so only the date survives.
-                Dim s As DateTime = d.ToString(GetCurrentDateFormats())
-
-                _Return = s
+                _Return = d.ToString(GetCurrentDateFormats())
 
             Catch ex As Exception
                 ' Any parse failure, including Nothing input, reaches callers as a
