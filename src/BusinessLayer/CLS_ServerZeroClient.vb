@@ -115,13 +115,10 @@ Namespace BusinessLayer
 		Public Sub SendRequest(request As Request)
 			If request Is Nothing Then Throw New Exception("La solicitud no puede ser NULO")
 
-			Dim json As String
 			' The request is serialized twice: first to a JSON string stored in Data, then inside
 			' the envelope. ClientReceive undoes this in reverse order, reading the envelope first
 			' and then Data as the concrete type.
-			json = CLS_Json.SerializeObject(New MessageType With {.Type = eMessageType.REQUEST, .Data = CLS_Json.SerializeObject(request)})
-
-			_client.Send(json)
+			_client.Send(CLS_Json.SerializeObject(New MessageType With {.Type = eMessageType.REQUEST, .Data = CLS_Json.SerializeObject(request)}))
 		End Sub
 
 		''' <summary>
@@ -131,12 +128,9 @@ Namespace BusinessLayer
 		Public Sub SendResponse(response As Response)
 			If response Is Nothing Then Throw New Exception("La respuesta no puede ser NULO")
 
-			Dim json As String
 			' Same two-level envelope as SendRequest, tagged RESPONSE so the receiver deserializes
 			' Data as a Response.
-			json = CLS_Json.SerializeObject(New MessageType With {.Type = eMessageType.RESPONSE, .Data = CLS_Json.SerializeObject(response)})
-
-			_client.Send(json)
+			_client.Send(CLS_Json.SerializeObject(New MessageType With {.Type = eMessageType.RESPONSE, .Data = CLS_Json.SerializeObject(response)}))
 		End Sub
 
 		Private Sub ChangeStatus(Status As eStatus)

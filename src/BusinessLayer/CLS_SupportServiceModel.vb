@@ -209,8 +209,7 @@ Namespace BusinessLayer
         Public Sub New(contract_name As String)
             ' This reads the config of the assembly that called the constructor, not the running
             ' executable. For example, C:\app\Lib.dll reads C:\app\Lib.dll.config.
-            Dim data_assembly As String = [Assembly].GetCallingAssembly().Location & ".config"
-            Me.SetAddressAndBinding(contract_name, data_assembly)
+            Me.SetAddressAndBinding(contract_name, [Assembly].GetCallingAssembly().Location & ".config")
         End Sub
 
         Public Sub New(contract_name As String, assembly_filename_config As String)
@@ -241,20 +240,20 @@ Namespace BusinessLayer
 
             For Each node As XNode In xmlCollecion    ' nodo (<endpoint>...</endpoint>)
                 ' Comments and text nodes inside the client section are skipped.
-                Dim o As XElement = TryCast(node, XElement)
-                If o Is Nothing Then Continue For
+                Dim xmlEndpoint As XElement = TryCast(node, XElement)
+                If xmlEndpoint Is Nothing Then Continue For
                 Try
                     ' The contract match ignores case, and the first matching endpoint wins. An
                     ' endpoint without a contract attribute throws here and is skipped by the
                     ' catch below.
-                    If (o.Attribute("contract").Value.Equals(contract_name, StringComparison.OrdinalIgnoreCase) = True) Then
+                    If (xmlEndpoint.Attribute("contract").Value.Equals(contract_name, StringComparison.OrdinalIgnoreCase) = True) Then
 
                         ' establece el endpoit y el binding
-                        Me.WSHttpBinding_ = Me.GetWSHttpBinding(Me.ReadAttributeValue(o, "bindingConfiguration"))
+                        Me.WSHttpBinding_ = Me.GetWSHttpBinding(Me.ReadAttributeValue(xmlEndpoint, "bindingConfiguration"))
                         ' The binding is assigned before the address. If the address cannot be
                         ' parsed, the catch below clears the binding again, and the search
                         ' continues with the next endpoint.
-                        Me.EndpointAddress_ = Me.GetEndpointAddress(Me.ReadAttributeValue(o, "address"))
+                        Me.EndpointAddress_ = Me.GetEndpointAddress(Me.ReadAttributeValue(xmlEndpoint, "address"))
 
                         Exit Sub
                     End If
@@ -296,8 +295,7 @@ Namespace BusinessLayer
         Private Function GetEndpointAddress(ByVal URI_ As String) As EndpointAddress
             ' An empty or relative address throws UriFormatException. The caller's catch then
             ' ignores it.
-            Dim return_value As New Uri(URI_)
-            Return New EndpointAddress(return_value, New AddressHeader() {})
+            Return New EndpointAddress(New Uri(URI_), New AddressHeader() {})
         End Function
     End Class
 #End Region
