@@ -70,12 +70,11 @@ Public Class CLS_PERMISOS
                     If Permiso(i) = True Then
                         ' Column order is user id, subsystem id, flag index. It follows the table's
                         ' column order because no column list is given.
-                        Dim Res2 As Integer = Transaccion.ExecuteNonQuery("Insert into PaPerm " + _
+                        Res = Transaccion.ExecuteNonQuery("Insert into PaPerm " + _
                                             "VALUES  ( '" + UserID.ToString() + "'" + _
                                             ", " + Integer.Parse(Sistema).ToString() + _
                                             " , " + i.ToString + ")")
                         'SI LLEGO AQUI SIGNIFICA QUE SI SE PUDO INSERTAR EL PERMISO
-                        Res = Res2
                     End If
                 Next
                 Transaccion.CommitTransaction()
@@ -98,9 +97,8 @@ Public Class CLS_PERMISOS
     ''' </summary>
     Public Function DeleteByUser(ByVal UserId As Integer) As Integer
         Try
-            Dim Res As Integer = DataAccess.SqlHelper.ExecuteNonQuery("Delete from PaPerm " + _
+            Return DataAccess.SqlHelper.ExecuteNonQuery("Delete from PaPerm " + _
                                     "Where IDUSUARIO = " + UserId.ToString(), [GLOBAL].CONFIG.CONN_STRING_PASS)
-            Return Res
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("IMPOSIBLE BORRAR PERMISOS" + vbCrLf + ex.Message)
         End Try
@@ -120,12 +118,11 @@ Public Class CLS_PERMISOS
                 For i = 0 To 100
                     'VERIFICAMOS SI TIENE EL PREMISO
                     If Permiso(i) = True Then
-                        Dim Res2 As Integer = Transaccion.ExecuteNonQuery("Insert into PaPerm_Pues " + _
+                        Res = Transaccion.ExecuteNonQuery("Insert into PaPerm_Pues " + _
                                             "VALUES  ( '" + PuestoID.ToString() + "'" + _
                                             ", " + Integer.Parse(Sistema).ToString() + _
                                             " , " + i.ToString + ")")
                         'SI LLEGO AQUI SIGNIFICA QUE SI SE PUDO INSERTAR EL PERMISO
-                        Res = Res2
                     End If
                 Next
                 Transaccion.CommitTransaction()
@@ -152,12 +149,11 @@ Public Class CLS_PERMISOS
                 For i = 0 To 100
                     'VERIFICAMOS SI TIENE EL PREMISO
                     If Permiso(i) = True Then
-                        Dim Res2 As Integer = Transaccion.ExecuteNonQuery("Insert into PaPermGroup " + _
+                        Res = Transaccion.ExecuteNonQuery("Insert into PaPermGroup " + _
                                             "VALUES  ( '" + GroupID.ToString() + "'" + _
                                             ", " + Integer.Parse(Sistema).ToString() + _
                                             " , " + i.ToString + ")")
                         'SI LLEGO AQUI SIGNIFICA QUE SI SE PUDO INSERTAR EL PERMISO
-                        Res = Res2
                     End If
                 Next
                 Transaccion.CommitTransaction()
@@ -201,12 +197,11 @@ Public Class CLS_PERMISOS
                 For i = 0 To 100
                     'VERIFICAMOS SI TIENE EL PREMISO
                     If Permiso(i) = True Then
-                        Dim Res2 As Integer = Transaccion.ExecuteNonQuery("Insert into PaPerm " + _
+                        Res = Transaccion.ExecuteNonQuery("Insert into PaPerm " + _
                                             "VALUES  ( '" + UserID.ToString() + "'" + _
                                             ", " + Integer.Parse(Sistema).ToString() + _
                                             " , " + i.ToString + ")")
                         'SI LLEGO AQUI SIGNIFICA QUE SI SE PUDO INSERTAR EL PERMISO
-                        Res = Res2
                     End If
                 Next
                 Transaccion.CommitTransaction()
@@ -225,10 +220,8 @@ Public Class CLS_PERMISOS
     ''' </summary>
     Public Shared Function GetPermitById_(ByVal PermitId As Integer, ByVal nIDSIST As Integer) As DataTable
         Try
-            Dim TablaPermisosUsuario As DataTable = DataAccess.SqlHelper.ExecuteDatatable("Select * from PaPerm " + _
+            GetPermitById_ = DataAccess.SqlHelper.ExecuteDatatable("Select * from PaPerm " + _
                                    " Where CmIdSist = " + nIDSIST.ToString + " and CmId = " + CStr(PermitId), [GLOBAL].CONFIG.CONN_STRING_PASS)
-
-            GetPermitById_ = TablaPermisosUsuario
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("IMPOSIBLE OBTENER PERMISO" + vbCrLf + ex.Message)
         End Try

@@ -102,8 +102,7 @@ Public Class CLS_PERMISOS_COLLECTION
             'Obtenemos los permisos de cada sistema
             If DTsist Is Nothing = False Then
                 For Each oRw As DataRow In DTsist.Rows
-                    Dim PermPuesto As CLS_PERMISOS = CLS_PERMISOS.GetPermisosByPuestoAndSystem_(CInt(oRw("CmId")), nIdPuesto)
-                    PermCollectionPuesto.Add(PermPuesto)
+                    PermCollectionPuesto.Add(CLS_PERMISOS.GetPermisosByPuestoAndSystem_(CInt(oRw("CmId")), nIdPuesto))
                 Next
             End If
             Return PermCollectionPuesto
@@ -128,8 +127,7 @@ Public Class CLS_PERMISOS_COLLECTION
             If DTsist Is Nothing = False Then
                 'Obtenemos los permisos de cada sistema
                 For Each oRw As DataRow In DTsist.Rows
-                    Dim PermPuesto As CLS_PERMISOS = CLS_PERMISOS.GetPermisosByUserAndSystem_(CInt(oRw("CmId")), nIdUser)
-                    PermCollectionUser.Add(PermPuesto)
+                    PermCollectionUser.Add(CLS_PERMISOS.GetPermisosByUserAndSystem_(CInt(oRw("CmId")), nIdUser))
                 Next
             End If
 
