@@ -39,9 +39,9 @@ Public Class ColType
         If String.IsNullOrWhiteSpace(decl) Then Return Nothing
         Dim m = Regex.Match(decl.Trim().ToUpperInvariant(), "^(\w+)\s*(?:\(\s*(-?\d+|MAX)\s*(?:,\s*(\d+)\s*)?\))?")
         If Not m.Success Then Return Nothing
-        Dim a As Integer = -2, b As Integer = 0
-        If m.Groups(2).Success Then a = If(m.Groups(2).Value = "MAX", -1, CInt(m.Groups(2).Value))
-        If m.Groups(3).Success Then b = CInt(m.Groups(3).Value)
+        Dim size As Integer = -2, scale As Integer = 0
+        If m.Groups(2).Success Then size = If(m.Groups(2).Value = "MAX", -1, CInt(m.Groups(2).Value))
+        If m.Groups(3).Success Then scale = CInt(m.Groups(3).Value)
         Select Case m.Groups(1).Value
             Case "BIGINT" : Return New ColType(SqlKind.BigInt)
             Case "INT", "INTEGER" : Return New ColType(SqlKind.Int)
@@ -49,11 +49,11 @@ Public Class ColType
             Case "TINYINT" : Return New ColType(SqlKind.TinyInt)
             Case "BIT" : Return New ColType(SqlKind.Bit)
             Case "FLOAT", "DOUBLE", "REAL" : Return New ColType(SqlKind.Float)
-            Case "DECIMAL", "NUMERIC" : Return New ColType(SqlKind.Decimal, precision:=If(a > 0, Math.Min(a, 38), 18), scale:=b)
+            Case "DECIMAL", "NUMERIC" : Return New ColType(SqlKind.Decimal, precision:=If(size > 0, Math.Min(size, 38), 18), scale:=scale)
             Case "MONEY", "SMALLMONEY" : Return New ColType(SqlKind.Money)
             Case "DATETIME", "DATETIME2", "SMALLDATETIME" : Return New ColType(SqlKind.DateTime)
             Case "DATE" : Return New ColType(SqlKind.Date)
-            Case "NVARCHAR", "VARCHAR", "NCHAR", "CHAR", "TEXT" : Return New ColType(SqlKind.NVarChar, If(a = -1, -1, If(a > 0, Math.Min(a, 4000), 4000)))
+            Case "NVARCHAR", "VARCHAR", "NCHAR", "CHAR", "TEXT" : Return New ColType(SqlKind.NVarChar, If(size = -1, -1, If(size > 0, Math.Min(size, 4000), 4000)))
             Case "NTEXT" : Return New ColType(SqlKind.NVarChar, -1)
             Case "UNIQUEIDENTIFIER" : Return New ColType(SqlKind.NVarChar, 36)
         End Select
